@@ -1,0 +1,20 @@
+Imports System.IO
+Namespace Shell
+
+    Public Class HiddenItemBlock21
+        Inherits HiddenItem
+
+        Public Overrides Sub ReadFrom(reader As BinaryReader)
+            Try
+                MyBase.ReadFrom(reader)
+                ' Always ends invalid, with the stream just after the 8-byte header, not at the
+                ' block end.
+                Throw New InvalidOperationException("Block doesn't contains any relevant information")
+            Catch
+                MyBase.IsValid = False
+            End Try
+        End Sub
+
+    End Class
+
+End Namespace
