@@ -18,7 +18,7 @@ Namespace Serialization.PropertyStore
 		''' read. This encoding is used only for VT_LPSTR and VT_BSTR.
 		''' </summary>
 		Public Sub New(codepage As Int32)
-			_encoding = System.Text.Encoding.GetEncoding(codepage)
+			_encoding = GetCodePageEncoding(codepage)
 		End Sub
 
 		Public ReadOnly Property [Type] As VarEnum
