@@ -54,7 +54,7 @@ Public Class WinHexScript
 
             Using writer As New IO.StreamWriter(_scriptFile, True)
                 writer.WriteLine("FileAddrDump.Open(""" & path & """)")
-                writer.WriteLine("Offset.Set(" & offset)
+                writer.WriteLine("Offset.Set(" & offset & ")")
             End Using
 
             ' Process.Start does not wait for WinHex, so the script file has to remain after this

@@ -17,6 +17,16 @@ Namespace Cryptography
         Private _DisposedValue As Boolean
 #End Region
 
+#Region " Constructors "
+        Public Sub New(password As String, salt As Byte())
+            key = New Rfc2898DeriveBytes(password, salt, 10000, HashAlgorithmName.SHA256)
+            iV = key.GetBytes(16)
+            aes = New AesCryptoServiceProvider()
+            aes.Key = key.GetBytes(32)
+            aes.IV = iV
+        End Sub
+#End Region
+
 #Region " Public Methods "
         Public Function EncryptBytes(buffer As Byte()) As Byte()
             Dim output As New MemoryStream()

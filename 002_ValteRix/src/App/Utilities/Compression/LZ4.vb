@@ -7,8 +7,8 @@ Imports System.Buffer
 Namespace Global.App.Utilities.Compression
 Public Class LZ4
 
-    Private Shared ReadOnly dec32table As Int32()
-    Private Shared ReadOnly dec64table As Int32()
+    Private Shared ReadOnly dec32table As Int32() = {0, 3, 2, 3, 0, 0, 0, 0}
+    Private Shared ReadOnly dec64table As Int32() = {0, 0, 0, -1, 0, 1, 2, 3}
 
     Public Shared Function LZ4_uncompress_safe32(src() As Byte, dst() As Byte, ByVal src_0 As Int32, ByVal dst_0 As Int32, ByVal dst_len As Int32) As Int32
         ' Local Variables
