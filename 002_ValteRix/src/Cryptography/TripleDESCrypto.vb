@@ -31,7 +31,7 @@ Namespace Cryptography
                     Dim _output As Byte() = Nothing
                     ReDim _output(CInt(input.Length - 1))
                     Try
-                        cs.Read(_output, 0, CInt(input.Length))
+                        ReDim Preserve _output(cs.ReadAtLeast(_output, _output.Length, False) - 1)
                     Catch ex As CryptographicException
                         Throw
                     End Try
