@@ -17,6 +17,16 @@ Namespace Cryptography
         Private _DisposedValue As Boolean
 #End Region
 
+#Region " Constructors "
+        Public Sub New(password As String, salt As Byte())
+            key = New Rfc2898DeriveBytes(password, salt, 10000, HashAlgorithmName.SHA256)
+            iV = key.GetBytes(16)
+            aes = New AesCryptoServiceProvider()
+            aes.Key = key.GetBytes(32)
+            aes.IV = iV
+        End Sub
+#End Region
+
 #Region " Public Methods "
         Public Function EncryptBytes(buffer As Byte()) As Byte()
             Dim output As New MemoryStream()
@@ -36,7 +46,7 @@ Namespace Cryptography
                     Dim _output As Byte() = Nothing
                     ReDim _output(CInt(input.Length - 1))
                     Try
-                        cs.Read(_output, 0, CInt(input.Length))
+                        ReDim Preserve _output(cs.ReadAtLeast(_output, _output.Length, False) - 1)
                     Catch ex As CryptographicException
                         Throw
                     End Try
