@@ -71,11 +71,11 @@ Public Class Utilities
     End Function
 
     Public Shared Function RoundUp(value As Long, unit As Long) As Long
-        Return (value + (unit - 1)) \ unit * unit
+        Return ((value + (unit - 1)) \ unit) * unit
     End Function
 
     Public Shared Function RoundUp(value As Integer, unit As Integer) As Integer
-        Return (value + (unit - 1)) \ unit * unit
+        Return ((value + (unit - 1)) \ unit) * unit
     End Function
 
     Public Shared Function ToGuidLittleEndian(buffer As Byte(), offset As Integer) As System.Guid
