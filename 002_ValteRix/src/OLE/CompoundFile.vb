@@ -483,7 +483,6 @@ Namespace OLE
 
         Private Sub Load(ByVal stream As Stream, ByVal offset As Long)
 
-            stream.Seek(offset, SeekOrigin.Begin)
             Me._offset = offset
             Me._LoadMetaData(stream)
 
@@ -510,6 +509,8 @@ Namespace OLE
                 Me._stream = stream
                 Me._streamLength = stream.Length
 
+                'Seek only once the checks above passed, so a non-seekable stream gives a CFException:
+                stream.Seek(Me._offset, SeekOrigin.Begin)
                 Me._cfHeader.Load(stream)
 
                 'Initialize convenience values here:
