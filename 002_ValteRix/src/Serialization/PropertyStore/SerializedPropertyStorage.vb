@@ -20,8 +20,14 @@ Namespace Serialization.PropertyStore
 
 		Private _isTerminator As Boolean
 
+		''' <summary>
+		''' Ends by seeking to start + size, since the value terminator leaves the reader at its own
+		''' start.
+		''' </summary>
 		Public Sub New(reader As BinaryReader, codePage As Int32)
-			If reader.ReadUInt32() = 0 Then
+			Dim startPos As Int64 = reader.BaseStream.Position
+			Dim size As UInt32 = reader.ReadUInt32()
+			If size = 0 Then
 				_isTerminator = True
 				Exit Sub
 			End If
@@ -39,6 +45,8 @@ Namespace Serialization.PropertyStore
 				End If
 				_properties.Add(value)
 			Loop
+
+			reader.BaseStream.Seek(startPos + size, SeekOrigin.Begin)
 		End Sub
 
 		Public ReadOnly Property TerminatorFound As Boolean
