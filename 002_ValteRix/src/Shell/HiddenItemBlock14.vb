@@ -4,6 +4,10 @@ Namespace Shell
     Public Class HiddenItemBlock14
         Inherits HiddenItem
 
+        Public Sub New(encoding As System.Text.Encoding)
+            MyBase.New(encoding)
+        End Sub
+
         Public Overrides Sub ReadFrom(reader As BinaryReader)
             Try
                 MyBase.ReadFrom(reader)

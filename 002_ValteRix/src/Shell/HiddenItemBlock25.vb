@@ -4,6 +4,10 @@ Namespace Shell
     Public Class HiddenItemBlock25
         Inherits HiddenItem
 
+        Public Sub New(encoding As System.Text.Encoding)
+            MyBase.New(encoding)
+        End Sub
+
         Public Property UnknownTime1 As Date
         Public Property UnknownTime2 As Date
         Public Property UnknownTime3 As Date

@@ -1,0 +1,9 @@
+Imports System.Text
+
+Namespace Shell
+Partial Public Class HiddenItemBlockRecycleBindData
+    Public Sub New(encoding As Encoding)
+        MyBase.New(encoding)
+    End Sub
+End Class
+End Namespace
