@@ -68,7 +68,10 @@ Public Class ShellTests
     <Fact>
     Public Sub MyComputerListGivesPathTimesAndAttributes()
         Dim result = ReadList(Root(ShellFolder.CLSIDMyComputer),
-                              Item(Sub(w) w.Write(Encoding.ASCII.GetBytes(ChrW(&H2F) & "C:\" & New String(ChrW(0), 19)))),
+                              Item(Sub(w)
+                                  w.Write(CByte(&H2F))
+                                  w.Write(Encoding.ASCII.GetBytes("C:\" & New String(ChrW(0), 19)))
+                              End Sub),
                               Entry(&H31, "WINDOWS", "Windows", FileAttributes.Directory),
                               Entry(&H32, "NOTEPAD.EXE", "notepad.exe", FileAttributes.Archive Or FileAttributes.ReadOnly))
         Assert.Equal("C:\Windows" & Path.DirectorySeparatorChar & "notepad.exe", result.FullPath)
