@@ -40,7 +40,7 @@ Public Class UTF16Validator
         ' Only DecoderFallbackException is caught. A Nothing buffer throws NullReferenceException
         ' at buffer.Length and reaches the caller.
         Try
-            Dim encoding As New System.Text.UnicodeEncoding(False, True)
+            Dim encoding As New System.Text.UnicodeEncoding(False, True, True)
             ' Both lengths are set before decoding, so they are equal on success, and
             ' OriginalLength keeps the full byte count when the catch runs.
             mi_OriginalLength = buffer.Length

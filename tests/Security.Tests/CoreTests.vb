@@ -1,4 +1,5 @@
 Imports System.IO
+Imports RENLAVO.Sources.Devices
 Imports System.Text
 Imports ValteRix
 Imports ValteRix.Converters
@@ -89,7 +90,7 @@ Public Class CoreTests
         Dim utf16 As New UTF16Validator(Encoding.Unicode.GetBytes("Hi"))
         Assert.Equal("Hi", utf16.Value)
         Assert.Equal(4, utf16.Length)
-        Dim badUtf16 As New UTF16Validator(New Byte() {&H41, 0, 0, &HD8, &H42, 0})
+        Dim badUtf16 As New UTF16Validator(New Byte() {&H41, 0, 0, &HDC, &H42, 0})
         Assert.True(badUtf16.DecoderException)
         Assert.Equal("A", badUtf16.Value)
         Assert.Equal(2, badUtf16.Length)
