@@ -38,18 +38,23 @@ Public Class ShellTests
     End Function
 
     ''' <summary>
-    ''' A folder (&amp;H31) or file (&amp;H32) entry ending with its version 9 0xBEEF0004 block,
-    ''' whose last two bytes hold the block's offset in the item.
+    ''' A folder (&amp;H31) or file (&amp;H32) entry ending with its 0xBEEF0004 block (version 9,
+    ''' or 3 as Windows XP writes it), whose last two bytes hold the block's offset in the item.
     ''' </summary>
-    Private Shared Function Entry(type As Byte, shortName As String, longName As String, attributes As FileAttributes) As Byte()
+    Private Shared Function Entry(type As Byte, shortName As String, longName As String, attributes As FileAttributes, Optional version As UShort = 9) As Byte()
         Return Item(Sub(w)
                         w.Write(type) : w.Write(CByte(0)) : w.Write(0UI) : w.Write(Fat(Modified)) : w.Write(CShort(attributes))
                         w.Write(Encoding.ASCII.GetBytes(shortName & ChrW(0)))
                         If w.BaseStream.Position Mod 2 = 1 Then w.Write(CByte(0))
                         Dim offset = CUShort(w.BaseStream.Position)
                         Dim name = Encoding.Unicode.GetBytes(longName & ChrW(0))
-                        w.Write(CUShort(48 + name.Length)) : w.Write(CUShort(9)) : w.Write(&HBEEF0004)
-                        w.Write(Fat(Created)) : w.Write(Fat(Accessed)) : w.Write(CUShort(&H2E)) : w.Write(New Byte(27) {})
+                        w.Write(CUShort(If(version = 3, 22, 48) + name.Length)) : w.Write(version) : w.Write(&HBEEF0004)
+                        w.Write(Fat(Created)) : w.Write(Fat(Accessed))
+                        If version = 3 Then
+                            w.Write(CUShort(&H14)) : w.Write(CUShort(0))
+                        Else
+                            w.Write(CUShort(&H2E)) : w.Write(New Byte(27) {})
+                        End If
                         w.Write(name) : w.Write(offset)
                     End Sub)
     End Function
@@ -67,18 +72,25 @@ Public Class ShellTests
 
     <Fact>
     Public Sub MyComputerListGivesPathTimesAndAttributes()
-        Dim result = ReadList(Root(ShellFolder.CLSIDMyComputer),
-                              Item(Sub(w)
-                                  w.Write(CByte(&H2F))
-                                  w.Write(Encoding.ASCII.GetBytes("C:\" & New String(ChrW(0), 19)))
-                              End Sub),
-                              Entry(&H31, "WINDOWS", "Windows", FileAttributes.Directory),
-                              Entry(&H32, "NOTEPAD.EXE", "notepad.exe", FileAttributes.Archive Or FileAttributes.ReadOnly))
-        Assert.Equal("C:\Windows" & Path.DirectorySeparatorChar & "notepad.exe", result.FullPath)
+        Dim volume = Item(Sub(w)
+                              w.Write(CByte(&H2F))
+                              w.Write(Encoding.ASCII.GetBytes("C:\" & New String(ChrW(0), 19)))
+                          End Sub)
+        Dim file = Entry(&H32, "NOTEPAD.EXE", "notepad.exe", FileAttributes.Archive Or FileAttributes.ReadOnly)
+        Dim result = ReadList(Root(ShellFolder.CLSIDMyComputer), volume,
+                              Entry(&H31, "WINDOWS", "Windows", FileAttributes.Directory), file)
+        Assert.Equal("C:\Windows\notepad.exe", result.FullPath)
         Assert.Equal(Modified, result.LastModified)
         Assert.Equal(Created, result.Created)
         Assert.Equal(Accessed, result.Accessed)
         Assert.Equal(FileAttributes.Archive Or FileAttributes.ReadOnly, result.Attributes)
+        Assert.Equal("Type: 0x32 Length: " & file.Length, New ItemID With {.Data = file.Skip(2).ToArray()}.ToString())
+
+        ' Windows XP writes version 3 blocks, whose long name follows a 2-byte size.
+        Dim xp = ReadList(Root(ShellFolder.CLSIDMyComputer), volume,
+                          Entry(&H31, "WINDOWS", "WINDOWS", FileAttributes.Directory, 3),
+                          Entry(&H32, "NOTEPAD.EXE", "notepad.exe", FileAttributes.Archive, 3))
+        Assert.Equal("C:\WINDOWS\notepad.exe", xp.FullPath)
     End Sub
 
     <Fact>
@@ -89,8 +101,7 @@ Public Class ShellTests
                                         w.Write(Encoding.ASCII.GetBytes("\\srv\docs" & ChrW(0) & "Microsoft Network" & ChrW(0) & "Team docs" & ChrW(0)))
                                     End Sub),
                                Entry(&H31, "REPORTS", "Reports", FileAttributes.Directory))
-        Dim sep = Path.DirectorySeparatorChar
-        Assert.Equal("\\srv\docs" & sep & "Reports" & sep, network.FullPath)
+        Assert.Equal("\\srv\docs\Reports\", network.FullPath)
         Assert.Equal("Microsoft Network", network.NetworkType)
         Assert.Equal("Team docs", network.Description)
 

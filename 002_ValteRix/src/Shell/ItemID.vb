@@ -26,7 +26,7 @@ Public Class ItemID
     End Property
 
     Public Overrides Function ToString() As String
-        Return String.Format("Type: 0x{0:X2} Length: {1}", Type, Length)
+        Return String.Format("Type: 0x{0:X2} Length: {1}", CInt(Type), Length)
     End Function
 End Class
 End Namespace

@@ -106,12 +106,12 @@ Namespace Shell
         Me._created = DateConverter.FromWinDos(reader.ReadUInt32())
         Me._accessed = DateConverter.FromWinDos(reader.ReadUInt32())
         Me._flag = reader.ReadInt16()
-        ' The name starts at a version-dependent distance from the block start: 42 for version 3,
+        ' The name starts at a version-dependent distance from the version field at offset: 18 for version 3,
         ' 36 for 7, 40 for 8, and 44 for 9. Any other version reads the name right after the flag,
         ' at offset + 16.
         Select Case Me._version
           Case 3
-            reader.BaseStream.Seek(offset + 42L, SeekOrigin.Begin)
+            reader.BaseStream.Seek(offset + 18L, SeekOrigin.Begin)
 
           Case 7
             reader.BaseStream.Seek(offset + 36L, SeekOrigin.Begin)

@@ -134,7 +134,7 @@ Namespace Shell
                 itemPathComponent_L.ReadFrom(itemId.Data)
                 If Not String.IsNullOrEmpty(itemPathComponent_L.LongName) Then
                     _myComputer.Append(itemPathComponent_L.LongName)
-                    _myComputer.Append(Path.DirectorySeparatorChar)
+                    _myComputer.Append("\"c)
                 End If
             Catch ex As Exception
             End Try

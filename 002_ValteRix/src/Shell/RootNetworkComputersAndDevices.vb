@@ -136,7 +136,7 @@ Namespace Shell
         networkShare_L.ReadFrom(itemId.Data)
         If Not String.IsNullOrEmpty(networkShare_L.Name) Then
           Me._network.Append(networkShare_L.Name)
-          Me._network.Append(System.IO.Path.DirectorySeparatorChar)
+          Me._network.Append("\"c)
         End If
         Me._networkType = networkShare_L.NetworkType
         Me._description = networkShare_L.Description
@@ -155,7 +155,7 @@ Namespace Shell
         itemPathComponent_L.ReadFrom(itemId.Data)
         If Not String.IsNullOrEmpty(itemPathComponent_L.LongName) Then
           Me._network.Append(itemPathComponent_L.LongName)
-          Me._network.Append(System.IO.Path.DirectorySeparatorChar)
+          Me._network.Append("\"c)
         End If
       Catch ex As Exception
       End Try
