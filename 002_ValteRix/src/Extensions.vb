@@ -101,7 +101,7 @@ Public Module Extensions
     End Function
 
     ''' <summary>
-    ''' A size in binary units named by BinaryPrefix, for example "5.50 Kilobyte".
+    ''' A size in binary units named by BinaryPrefix, for example "5.5 Kilobyte".
     ''' </summary>
     <Extension()>
     Public Function ToFormattedString(ByVal size As Long) As String
