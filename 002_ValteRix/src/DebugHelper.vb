@@ -63,7 +63,10 @@ Public Class DebugHelper
             Dim sb As New Text.StringBuilder
             sb.AppendLine(String.Format("[Object] - ""{0}""", obj))
             For Each prop As System.Reflection.PropertyInfo In properties
-                sb.AppendLine(String.Format("{0}: {1}", prop.Name, prop.GetValue(obj, Nothing)))
+                ' Indexers such as List.Item or String.Chars need an index, so they are skipped.
+                If prop.GetIndexParameters().Length = 0 Then
+                    sb.AppendLine(String.Format("{0}: {1}", prop.Name, prop.GetValue(obj, Nothing)))
+                End If
             Next prop
             Return sb.ToString()
         End If
@@ -74,13 +77,13 @@ Public Class DebugHelper
     Public Shared Function GetLogName() As String
         ' Names have one-second resolution, so two calls within the same second return the same
         ' name.
-        Return String.Format("log_{0:ddMMyyyy_hhmmss}.txt", DateTime.Now)
+        Return String.Format("log_{0:ddMMyyyy_HHmmss}.txt", DateTime.Now)
     End Function
 
     ''' <summary>Generates a new error log file name.</summary>
     ''' <returns>The name for the error log file.</returns>
     Public Shared Function GetErrorLogName() As String
-        Return String.Format("errorlog_{0:ddMMyyyy_hhmmss}.txt", DateTime.Now)
+        Return String.Format("errorlog_{0:ddMMyyyy_HHmmss}.txt", DateTime.Now)
     End Function
 
 End Class

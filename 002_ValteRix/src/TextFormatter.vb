@@ -18,7 +18,7 @@ Public Class TextFormatter
     Public Sub New()
         oTextBuilder = New Text.StringBuilder
         Dim oNow As Date = Now
-        oTextBuilder.AppendFormat("Report generated on {0}", oNow.Year).AppendLine().AppendLine()
+        oTextBuilder.AppendFormat("Report generated on {0}", oNow).AppendLine().AppendLine()
     End Sub
 
     ''' <summary>
@@ -41,7 +41,7 @@ Public Class TextFormatter
     End Sub
 
     Public Sub AppendTitle(offset As Long, title As String)
-        Dim strOffset As String = String.Format("0x{0}  {1}", offset, title)
+        Dim strOffset As String = String.Format("0x{0:X8}  {1}", offset, title)
         oTextBuilder.AppendLine(strOffset)
         oTextBuilder.AppendLine(Line)
         InternalCreateHeader()
@@ -62,7 +62,7 @@ Public Class TextFormatter
     End Sub
 
     Public Sub AppendSubTitle(offset As Long, subTitle As String)
-        Dim strOffset As String = String.Format("0x{0}", offset)
+        Dim strOffset As String = String.Format("0x{0:X8}", offset)
         Dim name As String = subTitle
         oTextBuilder.AppendLine()
         oTextBuilder.Append(strOffset.PadRight(13))
@@ -82,7 +82,7 @@ Public Class TextFormatter
     End Sub
 
     Public Sub AppendSubTitle2(offset As Long, subTitle As String)
-        Dim strOffset As String = String.Format("0x{0}", offset)
+        Dim strOffset As String = String.Format("0x{0:X8}", offset)
         Dim name As String = subTitle
         oTextBuilder.Append(strOffset.PadRight(13))
         oTextBuilder.AppendLine(name.PadRight(43))
@@ -114,7 +114,7 @@ Public Class TextFormatter
     End Sub
 
     Public Sub Append(offset As Long, value As Byte, Optional information As String = "")
-        Dim strOffset As String = String.Format("0x{0}", offset)
+        Dim strOffset As String = String.Format("0x{0:X8}", offset)
         Dim type As String = value.GetType.ToString.Replace("System.", String.Empty)
         Dim data As String = String.Format("0x{0:X2}", value)
         If String.IsNullOrEmpty(information) Then
@@ -144,14 +144,14 @@ Public Class TextFormatter
     End Sub
 
     Public Sub AppendString(offset As Long, value As String)
-        Dim strOffset As String = String.Format("0x{0}", offset)
+        Dim strOffset As String = String.Format("0x{0:X8}", offset)
         Dim type As String = value.GetType.ToString.Replace("System.", String.Empty)
         Dim data As String = value
         InternalAppend(strOffset, type, data)
     End Sub
 
     Public Sub AppendString(offset As Long, value As String, information As String)
-        Dim strOffset As String = String.Format("0x{0}", offset)
+        Dim strOffset As String = String.Format("0x{0:X8}", offset)
         Dim type As String = value.GetType.ToString.Replace("System.", String.Empty)
         Dim data As String = value
         InternalAppend(strOffset, type, data, information)
@@ -175,7 +175,7 @@ Public Class TextFormatter
     End Sub
 
     Public Sub Append(offset As Long, value As Byte(), Optional information As String = "")
-        Dim strOffset As String = String.Format("0x{0}", offset)
+        Dim strOffset As String = String.Format("0x{0:X8}", offset)
         Dim type As String = value.GetType.ToString.Replace("System.", String.Empty)
         Dim data As String = BitConverter.ToString(value).Replace("-"c, " "c)
         If String.IsNullOrEmpty(information) Then
@@ -201,7 +201,7 @@ Public Class TextFormatter
     End Sub
 
     Public Sub Append(offset As Long, value As Int16, Optional information As String = "")
-        Dim strOffset As String = String.Format("0x{0}", offset)
+        Dim strOffset As String = String.Format("0x{0:X8}", offset)
         Dim type As String = value.GetType.ToString.Replace("System.", String.Empty)
         Dim data As String = String.Format("0x{0:X4}", value)
         If String.IsNullOrEmpty(information) Then
@@ -223,7 +223,7 @@ Public Class TextFormatter
     End Sub
 
     Public Sub Append(offset As Long, value As UInt16, Optional information As String = "")
-        Dim strOffset As String = String.Format("0x{0}", offset)
+        Dim strOffset As String = String.Format("0x{0:X8}", offset)
         Dim type As String = value.GetType.ToString.Replace("System.", String.Empty)
         Dim data As String = String.Format("0x{0:X4}", value)
         If String.IsNullOrEmpty(information) Then
@@ -248,7 +248,7 @@ Public Class TextFormatter
     End Sub
 
     Public Sub Append(offset As Long, value As Int32, Optional information As String = "")
-        Dim strOffset As String = String.Format("0x{0}", offset)
+        Dim strOffset As String = String.Format("0x{0:X8}", offset)
         Dim type As String = value.GetType.ToString.Replace("System.", String.Empty)
         Dim data As String = String.Format("0x{0:X8}", value)
         If String.IsNullOrEmpty(information) Then
@@ -270,7 +270,7 @@ Public Class TextFormatter
     End Sub
 
     Public Sub Append(offset As Long, value As UInt32, Optional information As String = "")
-        Dim strOffset As String = String.Format("0x{0}", offset)
+        Dim strOffset As String = String.Format("0x{0:X8}", offset)
         Dim type As String = value.GetType.ToString.Replace("System.", String.Empty)
         Dim data As String = String.Format("0x{0:X8}", value)
         If String.IsNullOrEmpty(information) Then
@@ -295,7 +295,7 @@ Public Class TextFormatter
     End Sub
 
     Public Sub Append(offset As Long, value As Int64, Optional information As String = "")
-        Dim strOffset As String = String.Format("0x{0}", offset)
+        Dim strOffset As String = String.Format("0x{0:X8}", offset)
         Dim type As String = value.GetType.ToString.Replace("System.", String.Empty)
         Dim data As String = String.Format("0x{0:X16}", value)
         If String.IsNullOrEmpty(information) Then
@@ -317,7 +317,7 @@ Public Class TextFormatter
     End Sub
 
     Public Sub Append(offset As Long, value As UInt64, Optional information As String = "")
-        Dim strOffset As String = String.Format("0x{0}", offset)
+        Dim strOffset As String = String.Format("0x{0:X8}", offset)
         Dim type As String = value.GetType.ToString.Replace("System.", String.Empty)
         Dim data As String = String.Format("0x{0:X16}", value)
         If String.IsNullOrEmpty(information) Then
@@ -343,7 +343,7 @@ Public Class TextFormatter
     End Sub
 
     Public Sub Append(offset As Long, value As Guid, Optional information As String = "")
-        Dim strOffset As String = String.Format("0x{0}", offset)
+        Dim strOffset As String = String.Format("0x{0:X8}", offset)
         Dim type As String = value.GetType.ToString.Replace("System.", String.Empty)
         Dim data As String = value.ToString.ToUpperInvariant
         If String.IsNullOrEmpty(information) Then
@@ -380,7 +380,7 @@ Public Class TextFormatter
     End Sub
 
     Public Sub Append(offset As Long, value As Boolean, Optional information As String = "")
-        Dim strOffset As String = String.Format("0x{0}", offset)
+        Dim strOffset As String = String.Format("0x{0:X8}", offset)
         Dim type As String = value.GetType.ToString.Replace("System.", String.Empty)
         Dim data As String = value.ToString
         If String.IsNullOrEmpty(information) Then
@@ -406,7 +406,7 @@ Public Class TextFormatter
     Public Sub Offset(br As IO.BinaryReader)
         Dim position As Long = br.BaseStream.Position
         oTextBuilder.AppendLine()
-        oTextBuilder.Append("Offset".PadRight(10)).Append("UNKNOWN").Append(String.Format("0x{0:X8}", position).PadRight(10)).Append(position.ToString.PadRight(10)).AppendLine()
+        oTextBuilder.Append("Offset".PadRight(10)).Append(String.Format("0x{0:X8}", position).PadRight(11)).Append(position.ToString.PadRight(10)).AppendLine()
     End Sub
 
     ''' <summary>

@@ -48,9 +48,11 @@ Public Class WinHexScript
     ' Writes a WinHex script that opens the given path at the given offset and runs it in WinHex.
     Private Sub ExecuteScript(path As String, offset As Long)
         Try
-            ' The extension is appended to the name GetTempFileName returns, so the script is a
-            ' separate new file and append mode starts it empty.
-            _scriptFile = IO.Path.GetTempFileName & ".whs"
+            ' The empty file GetTempFileName creates is renamed with the extension, so the script
+            ' is a new file, append mode starts it empty and no empty temp file is left behind.
+            Dim tempFile As String = IO.Path.GetTempFileName
+            _scriptFile = tempFile & ".whs"
+            IO.File.Move(tempFile, _scriptFile)
 
             Using writer As New IO.StreamWriter(_scriptFile, True)
                 writer.WriteLine("FileAddrDump.Open(""" & path & """)")

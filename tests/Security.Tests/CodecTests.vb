@@ -103,6 +103,10 @@ Public Class CodecTests
         Dim cipher As Byte() = New RC4Managed(key).EncryptBytes(Encoding.ASCII.GetBytes("Plaintext"))
         Assert.Equal(Convert.FromHexString("BBF316E8D940AF0AD3"), cipher)
         Assert.Equal("Plaintext", Encoding.ASCII.GetString(New RC4Managed(key).DecryptBytes(cipher)))
+
+        ' One instance encrypting in two chunks goes on with the same keystream.
+        Dim rc4 As New RC4Managed(key)
+        Assert.Equal(cipher, rc4.EncryptBytes(Encoding.ASCII.GetBytes("Plain")).Concat(rc4.EncryptBytes(Encoding.ASCII.GetBytes("text"))))
     End Sub
 
     <Fact>

@@ -52,6 +52,7 @@ Public Class CoreTests
         Dim text As String = DebugHelper.PrintObject(New Win32DiskDriveInfo With {.Model = "M1"})
         Assert.Contains("Model: M1", text)
         Assert.Contains("SerialNumber: ", text)
+        Assert.Contains("Length: 3", DebugHelper.PrintObject("abc"))
     End Sub
 
     <Fact>
@@ -62,7 +63,7 @@ Public Class CoreTests
         formatter.AppendString("text", "a string")
         Dim lines As String() = formatter.ToString().Split({Environment.NewLine}, StringSplitOptions.None)
         Dim header As String = lines.First(Function(l) l.StartsWith("Offset"))
-        Dim byteRow As String = lines.First(Function(l) l.StartsWith("0x16"))
+        Dim byteRow As String = lines.First(Function(l) l.StartsWith("0x00000010 "))
         Dim stringRow As String = lines.First(Function(l) l.EndsWith("a string"))
         Dim typeColumn As Integer = header.IndexOf("Type")
         Dim dataColumn As Integer = header.IndexOf("Data")

@@ -81,6 +81,8 @@ Public Class OleTests
         Assert.False(cf.ContainsStream("Missing"))
         Assert.True(cf.ContainsPropertySet("SummaryInformation"))
         Assert.False(cf.ContainsPropertySet("Small"))
+        Assert.False(cf.DirectoryEntries.First(Function(e) e.Name = "Small").IsPropertySet)
+        Assert.Equal("SummaryInformation", cf.DirectoryEntries.First(Function(e) e.Name = SummaryName).GetPropertySetName())
         Assert.Equal(SmallData, Bytes(cf.GetStream("Small")))
         Assert.Equal(LargeData, Bytes(cf.GetStream("Large")))
         Assert.Null(cf.GetStream("Missing"))
@@ -117,6 +119,16 @@ Public Class OleTests
         Assert.Throws(Of CFException)(Function() New CompoundFile(New GZipStream(New MemoryStream(), CompressionMode.Decompress)))
         Assert.ThrowsAny(Of IOException)(Function() New CompoundFile(IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"))))
 
+        ' A file cut after its header fails to load and is closed again.
+        Dim headerOnly As String = IO.Path.Combine(IO.Path.GetTempPath(), "ole-" & Guid.NewGuid().ToString("N") & ".cfb")
+        File.WriteAllBytes(headerOnly, CompoundFileBytes().Take(512).ToArray())
+        Try
+            Assert.Throws(Of CFCorruptedFileException)(Function() New CompoundFile(headerOnly))
+            Assert.DoesNotContain(headerOnly, Directory.GetFiles("/proc/self/fd").Select(Function(fd) New FileInfo(fd).LinkTarget))
+        Finally
+            File.Delete(headerOnly)
+        End Try
+
         ' Points the FAT entry of the large stream's first sector past the end of the table.
         Dim data As Byte() = CompoundFileBytes()
         Dim start As Integer
@@ -144,6 +156,15 @@ Public Class OleTests
             Assert.Equal(item.Value.Item1, propertySet.Properties(item.Key).Type)
             Assert.Equal(item.Value.Item2, propertySet.Properties(item.Key).Data)
         Next
+
+        ' UTF-8 (65001) is stored as the VT_I2 value -535.
+        Dim utf8 As Byte() = SummaryInformation()
+        BitConverter.GetBytes(CShort(-535)).CopyTo(utf8, 108)
+        store = New PropertySetStore()
+        store.ReadFrom(utf8)
+        Assert.Equal(65001, store.PropertySets.Single().CodePage)
+
+        Assert.StartsWith("qz(", New PropertyValue With {.Type = VarType.VT_NULL}.ToString())
     End Sub
 
     <Fact>

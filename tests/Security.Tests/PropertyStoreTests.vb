@@ -93,6 +93,13 @@ Public Class PropertyStoreTests
     End Sub
 
     <Fact>
+    Public Sub CurrencyAndDecimalKeepTheirScale()
+        Assert.Equal(12.3456D, ReadTyped(Bytes(CUShort(VarEnum.VT_CY), 0US, 123456L)).Value)
+        ' Reserved, scale 2, sign negative, Hi32 0, Lo64 12345.
+        Assert.Equal(-123.45D, ReadTyped(Bytes(CUShort(VarEnum.VT_DECIMAL), 0US, 0US, CByte(2), CByte(&H80), 0, 12345L)).Value)
+    End Sub
+
+    <Fact>
     Public Sub LpstrDecodesWithCodePage1252()
         Dim typed As TypedPropertyValue = ReadTyped(Bytes(CUShort(VarEnum.VT_LPSTR), 0US, 5, New Byte() {&H63, &H61, &H66, &HE9, 0, 0, 0, 0}))
         Assert.Equal("café", CStr(typed.Value))

@@ -122,6 +122,10 @@ Public Class ShellTests
     Public Sub ListLongerThanStreamThrows()
         Dim list As New ItemIDList(100)
         Assert.Throws(Of InvalidItemIDListException)(Sub() list.ReadFrom(New BinaryReader(New MemoryStream(New Byte(9) {}))))
+
+        Dim empty As New ItemIDList(0)
+        empty.ReadFrom(New BinaryReader(New MemoryStream(New Byte(9) {})))
+        Assert.Empty(empty.ToArray())
     End Sub
 
     Private Shared Function Block(id As Integer, version As UShort, payload As Byte(), check As UShort) As Byte()

@@ -295,8 +295,9 @@ Public Class XmlConfig
         Catch xmle As XmlException
             ' We get here only if there is a problem reading the XmlDocument.
             ' Therefore, we can assume that an error in the Xml markup.
-            ' We don't want to blow up the app, so lets just create a new file.
+            ' We don't want to blow up the app, so lets just create a new file and write the value to it.
             DeleteFile()
+            WriteValue(keyName, value)
 
         Catch ioe As IOException
             Throw

@@ -30,13 +30,14 @@ Namespace Cryptography
 #Region " Public Methods "
         Public Function EncryptBytes(buffer As Byte()) As Byte()
             Dim output As New MemoryStream()
-            Dim cs As New CryptoStream(output, aes.CreateEncryptor(), CryptoStreamMode.Write)
-            Try
-                cs.Write(buffer, 0, buffer.Length)
-                cs.FlushFinalBlock()
-            Catch ex As CryptographicException
-                Throw
-            End Try
+            Using cs As New CryptoStream(output, aes.CreateEncryptor(), CryptoStreamMode.Write)
+                Try
+                    cs.Write(buffer, 0, buffer.Length)
+                    cs.FlushFinalBlock()
+                Catch ex As CryptographicException
+                    Throw
+                End Try
+            End Using
             Return output.ToArray()
         End Function
 

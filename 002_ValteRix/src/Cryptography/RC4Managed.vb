@@ -13,6 +13,9 @@ Namespace Cryptography
         Private ReadOnly s As Byte() = New Byte(0 To 255) {}
         Private ReadOnly k As Byte()
         Private ReadOnly l As Integer
+        ' The keystream indices go on from one call to the next, as the state table does.
+        Private idx1 As Integer
+        Private idx2 As Integer
         Private _DisposedValue As Boolean
 #End Region
 
@@ -133,7 +136,7 @@ Namespace Cryptography
             If inputBuffer Is Nothing OrElse outputBuffer Is Nothing Then
                 Throw New ArgumentNullException()
             End If
-            Dim idx1 As Integer, i As Integer, idx2 As Integer
+            Dim i As Integer
             Dim inputLen As Integer = inputBuffer.Length
             outputBuffer = New Byte(0 To inputLen - 1) {}
             Dim temp As Byte

@@ -151,7 +151,7 @@ Namespace OLE
 
                 Dim sb As New StringBuilder
                 With sb
-                    .AppendFormat("Compound File Storage Debug Info - {0}", dt.Year).AppendLine.AppendLine.AppendLine()
+                    .AppendFormat("Compound File Storage Debug Info - {0}", dt).AppendLine.AppendLine.AppendLine()
                     .AppendFormat("FILE INFORMATION: {0}", _path).AppendLine()
                     .Append(New String("-"c, 165)).AppendLine()
 
@@ -449,6 +449,7 @@ Namespace OLE
             End If
 
             Me._path = filePath
+            Dim stream As FileStream = Nothing
 
             Try
 
@@ -468,13 +469,15 @@ Namespace OLE
                     Throw New IOException(String.Format("Storage.Load Error: {0}", NativeMethods.GetLastError()))
                 End If
 
-                Dim stream As New FileStream(handle, FileAccess.Read)
+                stream = New FileStream(handle, FileAccess.Read)
                 stream.Seek(0, SeekOrigin.Begin)
 
                 Me._LoadMetaData(stream)
 
             Catch
 
+                'A file that fails to load is closed here; only a loaded one is kept until Dispose.
+                If stream IsNot Nothing Then stream.Dispose()
                 Throw
 
             End Try
@@ -939,7 +942,10 @@ Namespace OLE
 
             For i As Integer = 0 To sectorIds.Count - 1
                 br.BaseStream.Seek(Me.SectorIdToAbsoluteOffset(sectorIds(i)), SeekOrigin.Begin)
-                cfStream.Write(br.ReadBytes(_bytesPerSector), 0, _bytesPerSector)
+                'A last sector cut short by the end of the file is padded with zeros to a whole sector:
+                Dim sectorData As Byte() = br.ReadBytes(_bytesPerSector)
+                ReDim Preserve sectorData(_bytesPerSector - 1)
+                cfStream.Write(sectorData, 0, _bytesPerSector)
             Next
 
             Return cfStream

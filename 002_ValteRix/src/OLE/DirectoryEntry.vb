@@ -79,7 +79,7 @@ Public Class DirectoryEntry
 
     Public ReadOnly Property IsPropertySet As Boolean Implements IDirectoryEntry.IsPropertySet
         Get
-            Dim startsWithPrefix As Boolean = Name.StartsWith(Me._propertySetNamePrefix)
+            Dim startsWithPrefix As Boolean = Name.StartsWith(Me._propertySetNamePrefix, StringComparison.Ordinal)
             Return startsWithPrefix
         End Get
     End Property

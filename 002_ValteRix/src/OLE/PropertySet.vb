@@ -218,7 +218,7 @@ Public Class PropertySet
         Select Case entry.Id
             Case 1
                 ' code page
-                Me._codepage = CInt(propValue.Data)
+                Me._codepage = CInt(propValue.Data) And &HFFFF
                 Return
             Case Integer.MinValue
                 ' locale

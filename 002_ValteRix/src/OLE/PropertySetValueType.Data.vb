@@ -12,7 +12,7 @@ Public Structure PropertyValue
 
     Public Overrides Function ToString() As String
         Dim formatStringSPV As String = StringDecoder.qz(-1185121312)
-        Return String.Format(CultureInfo.CurrentCulture, formatStringSPV, Type, Data.ToString())
+        Return String.Format(CultureInfo.CurrentCulture, formatStringSPV, Type, Data)
     End Function
 End Structure
 End Namespace

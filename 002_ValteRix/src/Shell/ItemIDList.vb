@@ -42,14 +42,15 @@ Public Class ItemIDList
             Throw New InvalidItemIDListException("Insufficient data.")
         End If
 
-        If (Me._length = 0) Then
-            Exit Sub
-        End If
-
         _reader = reader
         ' The start offset and reader are kept so that ToArray can reread the raw bytes, so the
         ' stream must stay open.
         _offset = reader.BaseStream.Position
+
+        If (Me._length = 0) Then
+            Exit Sub
+        End If
+
         ParseItemIDs(reader)
     End Sub
 

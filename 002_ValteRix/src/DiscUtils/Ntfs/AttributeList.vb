@@ -78,7 +78,7 @@ Public Class AttributeList
         Me._list.Clear()
 
         Dim i As Integer = 0
-        While i < buffer.Length
+        While i < buffer.Length - offset
             Dim rec As New AttributeListRecord()
             Dim length As Integer = rec.ReadFrom(buffer, offset + i)
             If length <= 0 Then

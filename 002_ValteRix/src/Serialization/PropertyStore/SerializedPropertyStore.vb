@@ -51,8 +51,8 @@ Namespace Serialization.PropertyStore
 				Exit Sub
 			End If
 
-			' Any exception ends the read quietly: storages already added stay in the list and
-			' IsError stays False.
+			' Any exception ends the read: storages already added stay in the list and IsError
+			' is set.
 			Try
 				length = reader.ReadUInt32()
 
@@ -82,6 +82,7 @@ Namespace Serialization.PropertyStore
 
 				Loop While reader.BaseStream.Position < maxPos
 			Catch
+				_isError = True
 			End Try
 
 		End Sub

@@ -83,9 +83,9 @@ Namespace Serialization.PropertyStore
 
 		Public Overrides Function ToString() As String
 			If _keyType = PropertyKeyType.Numeric Then
-				Return String.Format("{0}, {1} ({2})", Id, TypedProperty.Value, TypedProperty.Type)
+				Return String.Format("{0}, {1} ({2})", Id, TypedProperty?.Value, TypedProperty?.Type)
 			End If
-			Return String.Format("{0}, {1} ({2})", Name, TypedProperty.Value, TypedProperty.Type)
+			Return String.Format("{0}, {1} ({2})", Name, TypedProperty?.Value, TypedProperty?.Type)
 		End Function
 
 

@@ -66,7 +66,7 @@ Namespace Serialization.PropertyStore
 					Case VarEnum.VT_R8
 						_value = br.ReadDouble()
 					Case VarEnum.VT_CY
-						_value = New Decimal(br.ReadInt64())
+						_value = Decimal.FromOACurrency(br.ReadInt64())
 					Case VarEnum.VT_DATE
 						' OLE Automation date.
 						_value = DateTime.FromOADate(br.ReadDouble())
@@ -89,7 +89,12 @@ Namespace Serialization.PropertyStore
 
 						_value = (boolVal <> 0)
 					Case VarEnum.VT_DECIMAL
-						_value = br.ReadDecimal()
+						' DECIMAL: reserved WORD, scale, sign, Hi32, then Lo64 as its low and high DWORDs.
+						br.ReadUInt16()
+						Dim scale As Byte = br.ReadByte()
+						Dim sign As Byte = br.ReadByte()
+						Dim hi32 As Int32 = br.ReadInt32()
+						_value = New Decimal(br.ReadInt32(), br.ReadInt32(), hi32, sign <> 0, scale)
 					Case VarEnum.VT_I1
 						_value = br.ReadSByte()
 						' One-byte values carry three zero pad bytes to reach a four-byte
