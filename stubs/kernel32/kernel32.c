@@ -1,6 +1,6 @@
 /*
  * Stand-in for Windows' kernel32.dll: only CreateFile and GetLastError, the two functions that
- * ValteRix's OLE.NativeMethods binds. Built by 002_ValteRix/src/ValteRix.vbproj when not on
+ * ValteRix's OLE.NativeMethods binds. Built by ValteRix/src/ValteRix.vbproj when not on
  * Windows and copied beside the binaries as kernel32.dll.so, the name .NET probes for
  * "kernel32.dll".
  *
