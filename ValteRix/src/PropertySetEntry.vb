@@ -8,7 +8,6 @@ Public Class PropertySetEntry
     Public FMTID As Guid
     Public Offset As Int32
     Public Overrides Function ToString() As String
-        Dim formatStringSE As String = StringDecoder.qz(-1185121776)
-        Return String.Format(CultureInfo.CurrentCulture, formatStringSE, Me.FMTID.ToString(), Me.Offset)
+        Return String.Format(CultureInfo.CurrentCulture, StringDecoder.qz(-1185121776), Me.FMTID.ToString(), Me.Offset)
     End Function
 End Class

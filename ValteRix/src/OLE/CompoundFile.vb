@@ -34,7 +34,7 @@ Namespace OLE
         ''' <summary>
         ''' The compound sector's directory entries.
         ''' </summary>
-        Private _sectors As New List(Of DirectoryEntry)
+        Private _directoryEntries As New List(Of DirectoryEntry)
 
         ''' <summary>
         ''' The path to the compound file.
@@ -155,7 +155,7 @@ Namespace OLE
                     .AppendFormat("FILE INFORMATION: {0}", _path).AppendLine()
                     .Append(New String("-"c, 165)).AppendLine()
 
-                    .Append("GUID:".PadRight(34)).Append(BitConverter.ToString(Me._cfHeader.Guid)).AppendLine()
+                    .Append("GUID:".PadRight(34)).Append(BitConverter.ToString(Me._cfHeader.Signature)).AppendLine()
                     .Append("Version:".PadRight(34)).Append("v"c) _
                                                     .Append(Me._cfHeader.MajorVersion.ToString) _
                                                     .Append("."c).Append(Me._cfHeader.MinorVersion.ToString).AppendLine()
@@ -170,7 +170,7 @@ Namespace OLE
 
                     .Append("Sector Size:".PadRight(34)).Append(Me._cfHeader.SectorSize).Append(" Bytes (" & CStr(Me._bytesPerSector) & ") ").AppendLine()
                     .Append("Mini-Stream Sector Size:".PadRight(34)).Append(Me._cfHeader.MiniFATSectorSize).Append(" Bytes (" & CStr(Me._bytesPerMinisector) & ") ").AppendLine()
-                    .Append("Reserved1:".PadRight(34)).Append(Me._cfHeader.MinimumStarndardStreamSize).AppendLine()
+                    .Append("Reserved1:".PadRight(34)).Append(Me._cfHeader.MinimumStandardStreamSize).AppendLine()
                     .Append("First FAT Sector ID:".PadRight(34)).Append("0x").Append(String.Format("{0:x}", Me._cfHeader.FATSectorIds(0))).Append(" (" & CStr(Me._cfHeader.FATSectorIds(0))).Append(") @" & CStr(Me.SectorIdToAbsoluteOffset(sectorID:=Me._cfHeader.FATSectorIds(0))) & ")").AppendLine()
 
                     .Append("Number of FAT Sectors:".PadRight(34)).Append(Me._cfHeader.NumFATSectors).AppendLine()
@@ -231,9 +231,9 @@ Namespace OLE
                     .Append("Directory Length".PadLeft(11)).AppendLine()
                     .Append(New String("-"c, 165)).AppendLine()
 
-                    For i As Integer = 0 To (Me._sectors.Count - 1)
+                    For i As Integer = 0 To (Me._directoryEntries.Count - 1)
 
-                        Dim dirEntry As DirectoryEntry = Me._sectors(i)
+                        Dim dirEntry As DirectoryEntry = Me._directoryEntries(i)
 
                         .Append(i.ToString.PadRight(5))
 
@@ -285,7 +285,7 @@ Namespace OLE
         ''' <value>An array of DirectoryEntry objects.</value>
         Public ReadOnly Property DirectoryEntries() As List(Of DirectoryEntry)
             Get
-                Return Me._sectors
+                Return Me._directoryEntries
             End Get
         End Property
 
@@ -350,7 +350,7 @@ Namespace OLE
                 Return Nothing
             End If
 
-            For Each entry As DirectoryEntry In Me._sectors
+            For Each entry As DirectoryEntry In Me._directoryEntries
                 If (entry.Name = streamName) Then
                     Return Me.GetStream(entry)
                 End If
@@ -370,7 +370,7 @@ Namespace OLE
             Dim stream As Stream = Nothing
             Dim sectorIDs As List(Of Integer)
 
-            If (entry.StreamLength < Me._cfHeader.MinimumStarndardStreamSize) Then
+            If (entry.StreamLength < Me._cfHeader.MinimumStandardStreamSize) Then
 
                 'Get Mini-Stream
                 sectorIDs = Me._GetSectorIds(sectorId:=entry.SectorID, storageType:=ChainType.Ministream)
@@ -508,7 +508,7 @@ Namespace OLE
             Try
 
                 Me._cfHeader = New FileHeader()
-                Me._sectors = New List(Of DirectoryEntry)()
+                Me._directoryEntries = New List(Of DirectoryEntry)()
                 Me._stream = stream
                 Me._streamLength = stream.Length
 
@@ -539,7 +539,7 @@ Namespace OLE
                 'Load directory entries:
                 Me._FillDirectoryEntries()
 
-                If (Me._sectors.Count = 0) Then
+                If (Me._directoryEntries.Count = 0) Then
                     Return
                 End If
 
@@ -847,12 +847,12 @@ Namespace OLE
 
         ''' <summary>
         ''' Subroutine: for each sector ID in the directory sector chain, locate and read each
-        ''' directory entry and store it in the compound file's (this) list of sectors (directory entries).
+        ''' directory entry and store it in the compound file's (this) list of directory entries.
         ''' </summary>
         Private Sub _FillDirectoryEntries()
 
-            ' Find and read each sector in the Directory-Sector chain, and populate the Sectors(List(Of Sector))
-            ' member of this instance with Sectors. Upon this subrutine's return, the Sectors member will contain
+            ' Find and read each sector in the Directory-Sector chain, and populate the directory entries
+            ' member of this instance. Upon this subrutine's return, the directory entries member will contain
             ' nodes representing both Storage and Stream objects.
 
             ' Get Sector ID's for sectors containing the directory entries:
@@ -876,7 +876,7 @@ Namespace OLE
                 dirEntry.Read(directoryEntryStream)
 
                 If Not (String.IsNullOrEmpty(dirEntry.Name)) Then
-                    Me._sectors.Add(dirEntry)
+                    Me._directoryEntries.Add(dirEntry)
                 End If
 
             Loop
@@ -967,7 +967,7 @@ Namespace OLE
             Dim maxListIndex As Integer = sectorIds.Count - 1
 
             Dim sectorId As Integer
-            Dim miniStreamSectorIDs As List(Of Integer) = Me._GetSectorIds(Me._sectors(0).SectorID, ChainType.RegularStream)
+            Dim miniStreamSectorIDs As List(Of Integer) = Me._GetSectorIds(Me._directoryEntries(0).SectorID, ChainType.RegularStream)
             Dim absoluteMiniStreamSectorIndex As Integer
             Dim ministreamOffset As Long
 
@@ -1034,9 +1034,9 @@ Namespace OLE
                                 Me._mfat = Nothing
                             End If
 
-                            If (Me._sectors IsNot Nothing) Then
-                                Me._sectors.Clear()
-                                Me._sectors = Nothing
+                            If (Me._directoryEntries IsNot Nothing) Then
+                                Me._directoryEntries.Clear()
+                                Me._directoryEntries = Nothing
                             End If
 
                         End If

@@ -9,7 +9,6 @@ Namespace OLE
 ''' Запись в каталоге
 ''' </summary>
 Public Class DirectoryEntry
-    Inherits Object
     Implements IDirectoryEntry
 
     Private ReadOnly _propertySetNamePrefix As String
@@ -79,8 +78,7 @@ Public Class DirectoryEntry
 
     Public ReadOnly Property IsPropertySet As Boolean Implements IDirectoryEntry.IsPropertySet
         Get
-            Dim startsWithPrefix As Boolean = Name.StartsWith(Me._propertySetNamePrefix, StringComparison.Ordinal)
-            Return startsWithPrefix
+            Return Name.StartsWith(Me._propertySetNamePrefix, StringComparison.Ordinal)
         End Get
     End Property
 

@@ -11,7 +11,7 @@ Namespace OLE
         ''' <summary>
         ''' The 8-byte signature, D0 CF 11 E0 A1 B1 1A E1 for a valid file.
         ''' </summary>
-        Public ReadOnly Property Guid As Byte()
+        Public ReadOnly Property Signature As Byte()
         Public ReadOnly Property Clsid As Guid
         Public ReadOnly Property MinorVersion As UShort
         Public ReadOnly Property MajorVersion As UShort
@@ -36,7 +36,7 @@ Namespace OLE
         ''' <summary>
         ''' The mini stream cutoff: streams shorter than this live in the mini stream.
         ''' </summary>
-        Public ReadOnly Property MinimumStarndardStreamSize As Integer
+        Public ReadOnly Property MinimumStandardStreamSize As Integer
         Public ReadOnly Property MiniFATSectorID As Integer
         Public ReadOnly Property NumMiniFATSectors As Integer
         Public ReadOnly Property FirstDifatSectorID As Integer
@@ -53,7 +53,7 @@ Namespace OLE
         Public Sub Load(ByVal stream As Stream)
 
             Dim reader As New BinaryReader(stream)
-            _Guid = reader.ReadBytes(8)
+            _Signature = reader.ReadBytes(8)
             _Clsid = New Guid(reader.ReadBytes(16))
             _MinorVersion = reader.ReadUInt16()
             _MajorVersion = reader.ReadUInt16()
@@ -66,7 +66,7 @@ Namespace OLE
             Me.FirstDirectorySectorID = reader.ReadInt32()
             'Transaction signature:
             reader.Skip(4)
-            _MinimumStarndardStreamSize = reader.ReadInt32()
+            _MinimumStandardStreamSize = reader.ReadInt32()
             _MiniFATSectorID = reader.ReadInt32()
             _NumMiniFATSectors = reader.ReadInt32()
             _FirstDifatSectorID = reader.ReadInt32()

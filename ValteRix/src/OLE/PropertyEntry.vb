@@ -10,8 +10,7 @@ Public Structure PropertyEntry
     Public Offset As Integer
 
     Public Overrides Function ToString() As String
-        Dim formatStringSPE As String = StringDecoder.qz(-1185122091)
-        Return String.Format(CultureInfo.CurrentCulture, formatStringSPE, Id, Offset)
+        Return String.Format(CultureInfo.CurrentCulture, StringDecoder.qz(-1185122091), Id, Offset)
     End Function
 End Structure
 End Namespace

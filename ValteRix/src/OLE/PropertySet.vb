@@ -100,7 +100,7 @@ Public Class PropertySet
     ''' Unlisted types are stored with Data left as Nothing.
     ''' </summary>
     Private Sub DoReadProperty(ByVal reader As BinaryReader, ByVal entry As PropertyEntry)
-        reader.BaseStream.Seek((_position + CInt(entry.Offset)), SeekOrigin.Begin)
+        reader.BaseStream.Seek((_position + entry.Offset), SeekOrigin.Begin)
 
         Dim propValue As PropertyValue = New PropertyValue()
         propValue.Type = CType(reader.ReadInt32(), VarType)
@@ -181,9 +181,9 @@ Public Class PropertySet
 
                 For i As Integer = 0 To vecLength - 1
                     ' This value is the byte length of the next string, not an ID.
-                    Dim id As Integer = reader.ReadInt32()
-                    EnsureAvailable(reader, id, 1)
-                    Dim value As String = reader.ReadAnsiString(id, CodePage)
+                    Dim itemLength As Integer = reader.ReadInt32()
+                    EnsureAvailable(reader, itemLength, 1)
+                    Dim value As String = reader.ReadAnsiString(itemLength, CodePage)
                     names(i) = value.TrimEnd(Convert.ToChar(0))
                 Next i
 

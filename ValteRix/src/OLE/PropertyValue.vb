@@ -11,8 +11,7 @@ Public Structure PropertyValue
     Public Data As Object
 
     Public Overrides Function ToString() As String
-        Dim formatStringSPV As String = StringDecoder.qz(-1185121312)
-        Return String.Format(CultureInfo.CurrentCulture, formatStringSPV, Type, Data)
+        Return String.Format(CultureInfo.CurrentCulture, StringDecoder.qz(-1185121312), Type, Data)
     End Function
 End Structure
 End Namespace
