@@ -37,192 +37,193 @@ Friend Interface IShellItemNative
 End Interface
 
 <ComImport(), Guid("B4DB1657-70D7-485E-8E3E-6FCB5A5C1802"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)>
-Friend Interface IConnectionBase
+Friend Interface IModalWindow
     <PreserveSig(), MethodImpl(MethodImplOptions.InternalCall)>
-    Function Connect(<[In]()> owner As IntPtr) As Integer
+    Function Show(<[In]()> owner As IntPtr) As Integer
 End Interface
 
 ''' <summary>
-''' COM interop does not place inherited members in a derived vtable. Connect is therefore
+''' COM interop does not place inherited members in a derived vtable. Show is therefore
 ''' redeclared with Shadows so it holds the first slot after IUnknown, as it does in
-''' IConnectionBase.
+''' IModalWindow.
 ''' </summary>
 <ComImport(), Guid("42F85136-DB7E-439C-85F1-E4075D135FC8"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)>
-Friend Interface IItemCollection
-    Inherits IConnectionBase
+Friend Interface IFileDialog
+    Inherits IModalWindow
 
     <PreserveSig(), MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Function Connect(<[In]()> owner As IntPtr) As Integer
+    Shadows Function Show(<[In]()> owner As IntPtr) As Integer
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub Register(<[In]()> count As UInteger, <[In](), MarshalAs(UnmanagedType.LPArray)> specs As IntPtr)
+    Sub SetFileTypes(<[In]()> count As UInteger, <[In](), MarshalAs(UnmanagedType.LPArray)> specs As IntPtr)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub Remove(<[In]()> index As UInteger)
+    Sub SetFileTypeIndex(<[In]()> index As UInteger)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub Count(ByRef total As UInteger)
+    Sub GetFileTypeIndex(ByRef index As UInteger)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub IndexOf(<[In](), MarshalAs(UnmanagedType.Interface)> item As IntPtr, ByRef index As UInteger)
+    Sub Advise(<[In](), MarshalAs(UnmanagedType.Interface)> events As IntPtr, ByRef cookie As UInteger)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub RemoveAt(<[In]()> index As UInteger)
+    Sub Unadvise(<[In]()> cookie As UInteger)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub Insert(<[In]()> identifier As ShellNative.ItemIdentifier)
+    Sub SetOptions(<[In]()> options As ShellNative.ItemIdentifier)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub [Get](ByRef identifier As ShellNative.ItemIdentifier)
+    Sub GetOptions(ByRef options As ShellNative.ItemIdentifier)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub Append(<[In](), MarshalAs(UnmanagedType.Interface)> item As IShellItemNative)
+    Sub SetDefaultFolder(<[In](), MarshalAs(UnmanagedType.Interface)> folder As IShellItemNative)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub Prepend(<[In](), MarshalAs(UnmanagedType.Interface)> item As IShellItemNative)
+    Sub SetFolder(<[In](), MarshalAs(UnmanagedType.Interface)> folder As IShellItemNative)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub Detach(<MarshalAs(UnmanagedType.Interface)> ByRef item As IShellItemNative)
+    Sub GetFolder(<MarshalAs(UnmanagedType.Interface)> ByRef folder As IShellItemNative)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub Attach(<MarshalAs(UnmanagedType.Interface)> ByRef item As IShellItemNative)
+    Sub GetCurrentSelection(<MarshalAs(UnmanagedType.Interface)> ByRef item As IShellItemNative)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub SetName(<[In](), MarshalAs(UnmanagedType.LPWStr)> name As String)
+    Sub SetFileName(<[In](), MarshalAs(UnmanagedType.LPWStr)> name As String)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub GetName(<MarshalAs(UnmanagedType.LPWStr)> ByRef name As String)
+    Sub GetFileName(<MarshalAs(UnmanagedType.LPWStr)> ByRef name As String)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
     Sub SetTitle(<[In](), MarshalAs(UnmanagedType.LPWStr)> title As String)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub SetPath(<[In](), MarshalAs(UnmanagedType.LPWStr)> path As String)
+    Sub SetOkButtonLabel(<[In](), MarshalAs(UnmanagedType.LPWStr)> text As String)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub SetLabel(<[In](), MarshalAs(UnmanagedType.LPWStr)> label As String)
+    Sub SetFileNameLabel(<[In](), MarshalAs(UnmanagedType.LPWStr)> label As String)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub Swap(<MarshalAs(UnmanagedType.Interface)> ByRef item As IShellItemNative)
+    Sub GetResult(<MarshalAs(UnmanagedType.Interface)> ByRef item As IShellItemNative)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub Move(<[In](), MarshalAs(UnmanagedType.Interface)> item As IShellItemNative, mode As ShellNative.ItemCompareMode)
+    Sub AddPlace(<[In](), MarshalAs(UnmanagedType.Interface)> item As IShellItemNative, placement As ShellNative.ItemCompareMode)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub SetTag(<[In](), MarshalAs(UnmanagedType.LPWStr)> tag As String)
+    Sub SetDefaultExtension(<[In](), MarshalAs(UnmanagedType.LPWStr)> extension As String)
 
     ''' <summary>
     ''' UnmanagedType.Error passes errorCode as a 32-bit HRESULT value.
     ''' </summary>
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub Fail(<MarshalAs(UnmanagedType.Error)> errorCode As Integer)
+    Sub Close(<MarshalAs(UnmanagedType.Error)> errorCode As Integer)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub Identify(<[In]()> ByRef id As Guid)
+    Sub SetClientGuid(<[In]()> ByRef id As Guid)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub Clear()
+    Sub ClearClientData()
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub Adopt(<MarshalAs(UnmanagedType.Interface)> handle As IntPtr)
+    Sub SetFilter(<MarshalAs(UnmanagedType.Interface)> filter As IntPtr)
 End Interface
 
 ''' <summary>
-''' Every IItemCollection member is redeclared here in the same order, because the runtime ignores
-''' inherited declarations when laying out this vtable. Any change to IItemCollection must be
+''' Every IFileDialog member is redeclared here in the same order, because the runtime ignores
+''' inherited declarations when laying out this vtable. Any change to IFileDialog must be
 ''' repeated here.
 ''' </summary>
 <ComImport(), Guid("D57C7288-D4AD-4768-BE02-9D969532D960"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)>
-Friend Interface IItemCollectionExtended
-    Inherits IItemCollection
+Friend Interface IFileOpenDialog
+    Inherits IFileDialog
 
     ''' <summary>
-    ''' Connect is again redeclared first so it stays in the first slot after IUnknown.
+    ''' Show is again redeclared first so it stays in the first slot after IUnknown.
     ''' </summary>
     <PreserveSig(), MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Function Connect(<[In]()> owner As IntPtr) As Integer
+    Shadows Function Show(<[In]()> owner As IntPtr) As Integer
 
     ''' <summary>
-    ''' RegisterEx takes the slot that Register has in IItemCollection. ByRef passes the address of
-    ''' specs rather than its value.
+    ''' SetFileTypes is redeclared in the slot it has in IFileDialog, but ByRef passes the address
+    ''' of specs rather than its value.
     ''' </summary>
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub RegisterEx(<[In]()> count As UInteger, <[In]()> ByRef specs As IntPtr)
+    Shadows Sub SetFileTypes(<[In]()> count As UInteger, <[In]()> ByRef specs As IntPtr)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub Remove(<[In]()> index As UInteger)
+    Shadows Sub SetFileTypeIndex(<[In]()> index As UInteger)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub Count(ByRef total As UInteger)
+    Shadows Sub GetFileTypeIndex(ByRef index As UInteger)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub IndexOf(<[In](), MarshalAs(UnmanagedType.Interface)> item As IntPtr, ByRef index As UInteger)
+    Shadows Sub Advise(<[In](), MarshalAs(UnmanagedType.Interface)> events As IntPtr, ByRef cookie As UInteger)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub RemoveAt(<[In]()> index As UInteger)
+    Shadows Sub Unadvise(<[In]()> cookie As UInteger)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub Insert(<[In]()> identifier As ShellNative.ItemIdentifier)
+    Shadows Sub SetOptions(<[In]()> options As ShellNative.ItemIdentifier)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub [Get](ByRef identifier As ShellNative.ItemIdentifier)
+    Shadows Sub GetOptions(ByRef options As ShellNative.ItemIdentifier)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub Append(<[In](), MarshalAs(UnmanagedType.Interface)> item As IShellItemNative)
+    Shadows Sub SetDefaultFolder(<[In](), MarshalAs(UnmanagedType.Interface)> folder As IShellItemNative)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub Prepend(<[In](), MarshalAs(UnmanagedType.Interface)> item As IShellItemNative)
+    Shadows Sub SetFolder(<[In](), MarshalAs(UnmanagedType.Interface)> folder As IShellItemNative)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub Detach(<MarshalAs(UnmanagedType.Interface)> ByRef item As IShellItemNative)
+    Shadows Sub GetFolder(<MarshalAs(UnmanagedType.Interface)> ByRef folder As IShellItemNative)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub Attach(<MarshalAs(UnmanagedType.Interface)> ByRef item As IShellItemNative)
+    Shadows Sub GetCurrentSelection(<MarshalAs(UnmanagedType.Interface)> ByRef item As IShellItemNative)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub SetName(<[In](), MarshalAs(UnmanagedType.LPWStr)> name As String)
+    Shadows Sub SetFileName(<[In](), MarshalAs(UnmanagedType.LPWStr)> name As String)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub GetName(<MarshalAs(UnmanagedType.LPWStr)> ByRef name As String)
+    Shadows Sub GetFileName(<MarshalAs(UnmanagedType.LPWStr)> ByRef name As String)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
     Shadows Sub SetTitle(<[In](), MarshalAs(UnmanagedType.LPWStr)> title As String)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub SetPath(<[In](), MarshalAs(UnmanagedType.LPWStr)> path As String)
+    Shadows Sub SetOkButtonLabel(<[In](), MarshalAs(UnmanagedType.LPWStr)> text As String)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub SetLabel(<[In](), MarshalAs(UnmanagedType.LPWStr)> label As String)
+    Shadows Sub SetFileNameLabel(<[In](), MarshalAs(UnmanagedType.LPWStr)> label As String)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub Swap(<MarshalAs(UnmanagedType.Interface)> ByRef item As IShellItemNative)
+    Shadows Sub GetResult(<MarshalAs(UnmanagedType.Interface)> ByRef item As IShellItemNative)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub Move(<[In](), MarshalAs(UnmanagedType.Interface)> item As IShellItemNative, mode As ShellNative.ItemCompareMode)
+    Shadows Sub AddPlace(<[In](), MarshalAs(UnmanagedType.Interface)> item As IShellItemNative, placement As ShellNative.ItemCompareMode)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub SetTag(<[In](), MarshalAs(UnmanagedType.LPWStr)> tag As String)
+    Shadows Sub SetDefaultExtension(<[In](), MarshalAs(UnmanagedType.LPWStr)> extension As String)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub Fail(<MarshalAs(UnmanagedType.Error)> errorCode As Integer)
+    Shadows Sub Close(<MarshalAs(UnmanagedType.Error)> errorCode As Integer)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub Identify(<[In]()> ByRef id As Guid)
+    Shadows Sub SetClientGuid(<[In]()> ByRef id As Guid)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub Clear()
+    Shadows Sub ClearClientData()
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Shadows Sub Adopt(<MarshalAs(UnmanagedType.Interface)> handle As IntPtr)
+    Shadows Sub SetFilter(<MarshalAs(UnmanagedType.Interface)> filter As IntPtr)
 
     ''' <summary>
-    ''' ReplaceEx and ReplaceAllEx follow all inherited slots, so new members belong after them.
+    ''' GetResults and GetSelectedItems follow all inherited slots, so new members belong after
+    ''' them.
     ''' </summary>
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub ReplaceEx(<MarshalAs(UnmanagedType.Interface)> ByRef items As IItemList)
+    Sub GetResults(<MarshalAs(UnmanagedType.Interface)> ByRef items As IShellItemArray)
 
     <MethodImpl(MethodImplOptions.InternalCall)>
-    Sub ReplaceAllEx(<MarshalAs(UnmanagedType.Interface)> ByRef items As IItemList)
+    Sub GetSelectedItems(<MarshalAs(UnmanagedType.Interface)> ByRef items As IShellItemArray)
 End Interface
 
 ''' <summary>
@@ -230,22 +231,22 @@ End Interface
 ''' meaningful after a failure.
 ''' </summary>
 <ComImport(), Guid("B63EA76D-1F85-456F-A19C-48159EFA858B"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)>
-Friend Interface IItemList
+Friend Interface IShellItemArray
     <PreserveSig(), MethodImpl(MethodImplOptions.InternalCall)>
-    Function BindToObject(<[In](), MarshalAs(UnmanagedType.Interface)> bindContext As IntPtr, <[In]()> ByRef handlerId As Guid, <[In]()> ByRef interfaceId As Guid, ByRef result As IntPtr) As ComResult
+    Function BindToHandler(<[In](), MarshalAs(UnmanagedType.Interface)> bindContext As IntPtr, <[In]()> ByRef handlerId As Guid, <[In]()> ByRef interfaceId As Guid, ByRef result As IntPtr) As ComResult
 
     ''' <summary>
     ''' result is a raw interface pointer with no runtime wrapper, so the caller owns its reference
     ''' and must release it with Marshal.Release.
     ''' </summary>
     <PreserveSig(), MethodImpl(MethodImplOptions.InternalCall)>
-    Function GetItemAt(<[In]()> flags As Integer, <[In]()> ByRef interfaceId As Guid, ByRef result As IntPtr) As ComResult
+    Function GetPropertyStore(<[In]()> flags As Integer, <[In]()> ByRef interfaceId As Guid, ByRef result As IntPtr) As ComResult
 
     <PreserveSig(), MethodImpl(MethodImplOptions.InternalCall)>
-    Function GetItemById(<[In]()> ByRef key As IntPtr, <[In]()> ByRef interfaceId As Guid, ByRef result As IntPtr) As ComResult
+    Function GetPropertyDescriptionList(<[In]()> ByRef key As IntPtr, <[In]()> ByRef interfaceId As Guid, ByRef result As IntPtr) As ComResult
 
     <PreserveSig(), MethodImpl(MethodImplOptions.InternalCall)>
-    Function GetAttributesOf(<[In]()> key As ShellNative.PropertyKeyRef, <[In]()> mask As ShellNative.AttributeMask, ByRef attributes As ShellNative.AttributeMask) As ComResult
+    Function GetAttributes(<[In]()> key As ShellNative.PropertyKeyRef, <[In]()> mask As ShellNative.AttributeMask, ByRef attributes As ShellNative.AttributeMask) As ComResult
 
     <PreserveSig(), MethodImpl(MethodImplOptions.InternalCall)>
     Function GetCount(ByRef total As UInteger) As ComResult
@@ -255,8 +256,8 @@ Friend Interface IItemList
     ''' wrapper, not by hand.
     ''' </summary>
     <PreserveSig(), MethodImpl(MethodImplOptions.InternalCall)>
-    Function EnumItems(<[In]()> index As UInteger, <MarshalAs(UnmanagedType.Interface)> ByRef item As IShellItemNative) As ComResult
+    Function GetItemAt(<[In]()> index As UInteger, <MarshalAs(UnmanagedType.Interface)> ByRef item As IShellItemNative) As ComResult
 
     <PreserveSig(), MethodImpl(MethodImplOptions.InternalCall)>
-    Function GetEnumeration(<MarshalAs(UnmanagedType.Interface)> ByRef enumerator As IntPtr) As ComResult
+    Function EnumItems(<MarshalAs(UnmanagedType.Interface)> ByRef enumerator As IntPtr) As ComResult
 End Interface

@@ -41,7 +41,7 @@ Namespace Shell
 
 			' An offset equal to the stream length passes this check; the reads that follow then
 			' throw.
-			If offset < 0 OrElse offset > (reader.BaseStream.Length - 0) Then
+			If offset < 0 OrElse offset > reader.BaseStream.Length Then
 				Throw New ArgumentOutOfRangeException("offset")
 			End If
 

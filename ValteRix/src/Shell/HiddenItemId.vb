@@ -6,7 +6,7 @@ Namespace Shell
         Empty = &HBEEF0000
         UrlFragment = &HBEEF0001
         UrlQuery = &HBEEF0002
-        Juntion = &HBEEF0003
+        Junction = &HBEEF0003
         IdFolderEx = &HBEEF0004
         DocFindData = &HBEEF0005
         Personalized = &HBEEF0006

@@ -20,8 +20,7 @@ Public Class ItemID
     ''' </summary>
     Public ReadOnly Property Length As UInt16
         Get
-            Dim size = Data?.Length + 2
-            Return CType(size, UInt16)
+            Return CType(Data?.Length + 2, UInt16)
         End Get
     End Property
 

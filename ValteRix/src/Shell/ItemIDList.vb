@@ -64,20 +64,20 @@ Public Class ItemIDList
 
     Private Sub ParseItemIDs(reader As BinaryReader)
         Try
-            Dim shitem As ItemID
+            Dim item As ItemID
 
             ' Stops at the terminator item: a size of 2 or less leaves Data as Nothing.
             While True
-                shitem = New ItemID()
+                item = New ItemID()
 
-                Dim reader2 = New ItemIDReader(shitem)
-                reader2.ReadFrom(reader)
+                Dim itemReader = New ItemIDReader(item)
+                itemReader.ReadFrom(reader)
 
-                If (shitem.Data Is Nothing) Then
+                If (item.Data Is Nothing) Then
                     Exit While
                 End If
 
-                _itemIds.Add(shitem)
+                _itemIds.Add(item)
             End While
         Catch
             Throw

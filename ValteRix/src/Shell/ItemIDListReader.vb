@@ -86,18 +86,16 @@ Public Class ItemIDListReader
         ' The body never uses item. Every pass processes the whole list with the same root, so the
         ' last pass gives the same values as the first.
         For Each item In idList
-            Dim clsId = _clsId
-
             ' Only these three root class ids are handled. Any other root leaves the path, times
             ' and attributes at their defaults: empty strings, DateTime.MinValue and zero.
-            If (clsId = ShellFolder.CLSIDInternetExplorer) Then
+            If (_clsId = ShellFolder.CLSIDInternetExplorer) Then
                 Dim reader = New RootInternetExplorer(Me._rootFolder)
                 reader.ProcessItemIdList(idList)
 
                 ' An Internet Explorer root supplies only the code page and the path.
                 _codepage = reader.CodePage
                 _fullPath = reader.FullPath
-            ElseIf (clsId = ShellFolder.CLSIDMyComputer) Then
+            ElseIf (_clsId = ShellFolder.CLSIDMyComputer) Then
                 Dim reader = New RootMyComputer(Me._rootFolder)
                 reader.ProcessItemIdList(idList)
 
@@ -106,7 +104,7 @@ Public Class ItemIDListReader
                 _created = reader.Created
                 _fullPath = reader.FullPath
                 _lastModified = reader.LastModified
-            ElseIf (clsId = ShellFolder.CLSIDNetworkComputersAndDevices) Then
+            ElseIf (_clsId = ShellFolder.CLSIDNetworkComputersAndDevices) Then
                 ' Network roots add the description and network type on top of the file details.
                 Dim reader = New RootNetworkComputersAndDevices(Me._rootFolder)
                 reader.ProcessItemIdList(idList)

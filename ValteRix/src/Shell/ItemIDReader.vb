@@ -7,8 +7,8 @@ Public Class ItemIDReader
 
     Private ReadOnly _itemID As ItemID
 
-    Public Sub New(shitem As ItemID)
-        _itemID = shitem
+    Public Sub New(item As ItemID)
+        _itemID = item
     End Sub
 
     Public ReadOnly Property Item As ItemID

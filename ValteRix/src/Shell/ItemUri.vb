@@ -69,14 +69,14 @@ Namespace Shell
           Me._flag = reader.ReadByte()
           Me._codePage = reader.ReadInt32()
           Me._url = reader.ReadNullTerminatedUnicodeString()
-          ' The last two bytes of the item hold a signed count of trailing extra data. Zero or
+          ' The last two bytes of the item hold a signed offset of the trailing extra data. Zero or
           ' negative leaves Fragment empty.
           reader.BaseStream.Seek(-2, SeekOrigin.End)
-          Dim num As Int16 = reader.ReadInt16()
-          If num > 0 Then
-            Dim data2 As ExtraUriData = New ExtraUriData(num)
-            data2.ReadFrom(reader)
-            Me._fragment = data2.Fragment
+          Dim extraDataOffset As Int16 = reader.ReadInt16()
+          If extraDataOffset > 0 Then
+            Dim extraData As ExtraUriData = New ExtraUriData(extraDataOffset)
+            extraData.ReadFrom(reader)
+            Me._fragment = extraData.Fragment
           End If
         End Using
       Catch

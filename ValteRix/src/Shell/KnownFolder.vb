@@ -198,11 +198,11 @@ Namespace Shell
     ''' Unknown ids are not an error; they yield the Guid formatted into a fixed template.
     ''' </summary>
     Public Shared Function GetDisplayName(ByVal folderId As Guid) As String
-      Dim text As String = String.Empty
-      If Not KnownFolder._folders.TryGetValue(folderId, text) Then
+      Dim displayName As String = String.Empty
+      If Not KnownFolder._folders.TryGetValue(folderId, displayName) Then
         Return String.Format(StringDecoder.qz(-1185108701), folderId)
       End If
-      Return text
+      Return displayName
     End Function
 
 #End Region

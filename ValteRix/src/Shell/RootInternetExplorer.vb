@@ -11,11 +11,9 @@ Namespace Shell
 
     Private ReadOnly _rootFolder As ItemRootFolder
 
-#Region "Convert ItemUri"
     Private _codePage As Int32
     Private _flag As Byte
     Private _fullPath As String = String.Empty
-#End Region
 
 #End Region
 
@@ -77,25 +75,23 @@ Namespace Shell
 
 #Region "Private Methods"
 
-#Region "Convert ItemUri"
     ''' <summary>
     ''' ItemUri.ReadFrom discards its own errors, so a malformed item still overwrites these fields
     ''' with whatever was read before the failure, possibly empty strings and zero.
     ''' </summary>
     Private Sub GetUriItem(ByVal itemId As ItemID)
       Try
-        Dim itemURI_L As ItemUri = New ItemUri(Me._rootFolder)
-        itemURI_L.ReadFrom(itemId.Data)
-        Me._codePage = itemURI_L.CodePage
-        Me._flag = itemURI_L.Flag
+        Dim uriItem As ItemUri = New ItemUri(Me._rootFolder)
+        uriItem.ReadFrom(itemId.Data)
+        Me._codePage = uriItem.CodePage
+        Me._flag = uriItem.Flag
         ' The two parts are joined with no separator, and an empty fragment leaves the URL
         ' unchanged.
-        Me._fullPath = itemURI_L.Url & itemURI_L.Fragment
+        Me._fullPath = uriItem.Url & uriItem.Fragment
       Catch ex As Exception
 
       End Try
     End Sub
-#End Region
 
 #End Region
 

@@ -19,7 +19,7 @@ Namespace Shell
         ''' Never cleared. A second ProcessItemIdList call appends to the existing path instead of
         ''' replacing it.
         ''' </summary>
-        Private ReadOnly _myComputer As StringBuilder
+        Private ReadOnly _fullPath As StringBuilder
 
         Private _accessed As DateTime
 
@@ -35,7 +35,7 @@ Namespace Shell
 
         Public Sub New(rootFolder As ItemRootFolder)
             _rootFolder = rootFolder
-            _myComputer = New StringBuilder()
+            _fullPath = New StringBuilder()
         End Sub
 
 #End Region
@@ -68,7 +68,7 @@ Namespace Shell
 
         Public ReadOnly Property FullPath As String Implements IShellItem.FullPath
             Get
-                Return _myComputer.ToString()
+                Return _fullPath.ToString()
             End Get
         End Property
 
@@ -115,10 +115,10 @@ Namespace Shell
         ''' </summary>
         Private Sub GetVolumeNameItem(itemId As ItemID)
             Try
-                Dim volumeName_L As New ItemVolumeName(_rootFolder)
-                volumeName_L.ReadFrom(itemId.Data)
-                If Not String.IsNullOrEmpty(volumeName_L.Name) Then
-                    _myComputer.Append(volumeName_L.Name)
+                Dim volumeName As New ItemVolumeName(_rootFolder)
+                volumeName.ReadFrom(itemId.Data)
+                If Not String.IsNullOrEmpty(volumeName.Name) Then
+                    _fullPath.Append(volumeName.Name)
                 End If
             Catch ex As Exception
             End Try
@@ -130,11 +130,11 @@ Namespace Shell
         ''' </summary>
         Private Sub GetFolderEntryItem(itemId As ItemID)
             Try
-                Dim itemPathComponent_L As New ItemPathComponent(_rootFolder)
-                itemPathComponent_L.ReadFrom(itemId.Data)
-                If Not String.IsNullOrEmpty(itemPathComponent_L.LongName) Then
-                    _myComputer.Append(itemPathComponent_L.LongName)
-                    _myComputer.Append("\"c)
+                Dim pathComponent As New ItemPathComponent(_rootFolder)
+                pathComponent.ReadFrom(itemId.Data)
+                If Not String.IsNullOrEmpty(pathComponent.LongName) Then
+                    _fullPath.Append(pathComponent.LongName)
+                    _fullPath.Append("\"c)
                 End If
             Catch ex As Exception
             End Try
@@ -147,17 +147,17 @@ Namespace Shell
         ''' </summary>
         Private Sub GetFileEntryItem(itemId As ItemID)
             Try
-                Dim itemPathComponent_L As New ItemPathComponent(_rootFolder)
-                itemPathComponent_L.ReadFrom(itemId.Data)
+                Dim pathComponent As New ItemPathComponent(_rootFolder)
+                pathComponent.ReadFrom(itemId.Data)
 
-                _myComputer.Append(itemPathComponent_L.LongName)
+                _fullPath.Append(pathComponent.LongName)
 
-                _accessed = itemPathComponent_L.Accessed
-                _attributes = itemPathComponent_L.Attributes
+                _accessed = pathComponent.Accessed
+                _attributes = pathComponent.Attributes
 
-                _created = itemPathComponent_L.Created
+                _created = pathComponent.Created
 
-                _lastModified = itemPathComponent_L.LastModified
+                _lastModified = pathComponent.LastModified
             Catch
             End Try
         End Sub

@@ -17,7 +17,7 @@ Namespace Shell
     ''' Never cleared. A second ProcessItemIdList call appends to the existing path instead of
     ''' replacing it.
     ''' </summary>
-    Private ReadOnly _network As StringBuilder
+    Private ReadOnly _fullPath As StringBuilder
 
     Private _accessed As DateTime
     Private _attributes As System.IO.FileAttributes
@@ -32,7 +32,7 @@ Namespace Shell
 
     Public Sub New(ByVal rootFolder As ItemRootFolder)
       Me._rootFolder = rootFolder
-      Me._network = New StringBuilder()
+      Me._fullPath = New StringBuilder()
     End Sub
 
 #End Region
@@ -71,7 +71,7 @@ Namespace Shell
 
     Public ReadOnly Property FullPath As String Implements ValteRix.Shell.IShellItem.FullPath
       Get
-        Return Me._network.ToString()
+        Return Me._fullPath.ToString()
       End Get
     End Property
 
@@ -132,14 +132,14 @@ Namespace Shell
     ''' </summary>
     Private Sub GetNetworkShareItem(ByVal itemId As ItemID)
       Try
-        Dim networkShare_L As ItemNetworkShare = New ItemNetworkShare(Me._rootFolder)
-        networkShare_L.ReadFrom(itemId.Data)
-        If Not String.IsNullOrEmpty(networkShare_L.Name) Then
-          Me._network.Append(networkShare_L.Name)
-          Me._network.Append("\"c)
+        Dim networkShare As ItemNetworkShare = New ItemNetworkShare(Me._rootFolder)
+        networkShare.ReadFrom(itemId.Data)
+        If Not String.IsNullOrEmpty(networkShare.Name) Then
+          Me._fullPath.Append(networkShare.Name)
+          Me._fullPath.Append("\"c)
         End If
-        Me._networkType = networkShare_L.NetworkType
-        Me._description = networkShare_L.Description
+        Me._networkType = networkShare.NetworkType
+        Me._description = networkShare.Description
       Catch ex As Exception
       End Try
     End Sub
@@ -151,11 +151,11 @@ Namespace Shell
     ''' </summary>
     Private Sub GetFolderEntryItem(ByVal itemId As ItemID)
       Try
-        Dim itemPathComponent_L As ItemPathComponent = New ItemPathComponent(Me._rootFolder)
-        itemPathComponent_L.ReadFrom(itemId.Data)
-        If Not String.IsNullOrEmpty(itemPathComponent_L.LongName) Then
-          Me._network.Append(itemPathComponent_L.LongName)
-          Me._network.Append("\"c)
+        Dim pathComponent As ItemPathComponent = New ItemPathComponent(Me._rootFolder)
+        pathComponent.ReadFrom(itemId.Data)
+        If Not String.IsNullOrEmpty(pathComponent.LongName) Then
+          Me._fullPath.Append(pathComponent.LongName)
+          Me._fullPath.Append("\"c)
         End If
       Catch ex As Exception
       End Try
@@ -168,13 +168,13 @@ Namespace Shell
     ''' </summary>
     Private Sub GetFileEntryItem(ByVal itemId As ItemID)
       Try
-        Dim itemPathComponent_L As ItemPathComponent = New ItemPathComponent(Me._rootFolder)
-        itemPathComponent_L.ReadFrom(itemId.Data)
-        Me._network.Append(itemPathComponent_L.LongName)
-        Me._accessed = itemPathComponent_L.Accessed
-        Me._attributes = itemPathComponent_L.Attributes
-        Me._created = itemPathComponent_L.Created
-        Me._lastModified = itemPathComponent_L.LastModified
+        Dim pathComponent As ItemPathComponent = New ItemPathComponent(Me._rootFolder)
+        pathComponent.ReadFrom(itemId.Data)
+        Me._fullPath.Append(pathComponent.LongName)
+        Me._accessed = pathComponent.Accessed
+        Me._attributes = pathComponent.Attributes
+        Me._created = pathComponent.Created
+        Me._lastModified = pathComponent.LastModified
       Catch ex As Exception
       End Try
     End Sub
