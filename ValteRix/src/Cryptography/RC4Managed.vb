@@ -147,7 +147,7 @@ Namespace Cryptography
                 s(idx1) = s(idx2)
                 s(idx2) = temp
                 Dim idx3 As Integer = ((CInt(s(idx1)) + CInt(s(idx2))) Mod 256)
-                outputBuffer(i) = CByte(inputBuffer(i) Xor s(idx3))
+                outputBuffer(i) = inputBuffer(i) Xor s(idx3)
             Next
             Return inputLen
         End Function

@@ -5,7 +5,7 @@ Partial Public Class Ascii85
     Private ReadOnly decodeBuffer As Byte()
     Private ReadOnly encodeBuffer As Byte()
     Private tuple As UInteger = 0
-    Private tupleLen As Integer = 0
+    Private linePos As Integer = 0
     Private ReadOnly zChar As Char = "z"c
     Private ReadOnly pow85 As UInteger() = {52200625UI, 614125UI, 7225UI, 85UI, 1UI}
 
@@ -83,15 +83,14 @@ Partial Public Class Ascii85
                 Next
             End If
 
-            Dim Output As String = Text.Encoding.UTF8.GetString(stream.ToArray)
-            Return Output
+            Return Text.Encoding.UTF8.GetString(stream.ToArray)
         End Using
     End Function
 
     Public Function Encode(ba As Byte()) As String
         Reset()
         Dim sb As New Text.StringBuilder(CInt(ba.Length * (CDbl(encodeBuffer.Length) / CDbl(decodeBuffer.Length))))
-        tupleLen = 0
+        linePos = 0
         If EnforceMarks Then
             AppendString(sb, "<~")
         End If
@@ -128,7 +127,7 @@ Partial Public Class Ascii85
         Array.Clear(encodeBuffer, 0, encodeBuffer.Length)
         Array.Clear(decodeBuffer, 0, decodeBuffer.Length)
         tuple = 0
-        tupleLen = 0
+        linePos = 0
     End Sub
 
     Private Sub EncodeTuple(sb As Text.StringBuilder)

@@ -10,22 +10,22 @@ Public NotInheritable Class Base32
             Return String.Empty
         End If
 
-        Dim result As Char() = New Char(Decimal.ToInt32(Decimal.Truncate(Decimal.Ceiling(data.Length / 5)) * 8) - 1) {}
+        Dim result As Char() = New Char(Decimal.ToInt32(Decimal.Ceiling(data.Length / 5) * 8) - 1) {}
         Dim resultIndex As Int32 = 0
         Dim currentVal As Byte = 0
-        Dim b As Byte = 5
+        Dim bitsRemaining As Byte = 5
         For Each dataByte As Byte In data
-            currentVal = CByte(currentVal Or (CInt(dataByte) >> (8 - b)))
+            currentVal = CByte(currentVal Or (CInt(dataByte) >> (8 - bitsRemaining)))
             result(resultIndex) = Constants.Alphabet(currentVal)
             resultIndex += 1
-            If b < 3 Then
-                currentVal = CByte((dataByte >> (3 - b)) And (31))
+            If bitsRemaining < 3 Then
+                currentVal = CByte((dataByte >> (3 - bitsRemaining)) And (31))
                 result(resultIndex) = Constants.Alphabet(currentVal)
                 resultIndex += 1
-                b = CByte(b + 5)
+                bitsRemaining = CByte(bitsRemaining + 5)
             End If
-            b = CByte(b - 3)
-            currentVal = CByte((dataByte << b) And 31)
+            bitsRemaining = CByte(bitsRemaining - 3)
+            currentVal = CByte((dataByte << bitsRemaining) And 31)
         Next
 
         If resultIndex <> result.Length Then

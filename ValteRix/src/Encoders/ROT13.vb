@@ -25,8 +25,7 @@ Public Class ROT13
             End Select
         Next
 
-        Dim ROT13Data As String = Encoding.ASCII.GetString(ROT13Bytes)
-        Return ROT13Data
+        Return Encoding.ASCII.GetString(ROT13Bytes)
     End Function
 End Class
 End Namespace

@@ -9,30 +9,29 @@ Public Class ROT18
 
         Dim rawBytes() As Byte = Encoding.ASCII.GetBytes(data)
         Dim totalBytes As Integer = rawBytes.Length - 1
-        Dim ROT13Bytes(totalBytes) As Byte
+        Dim ROT18Bytes(totalBytes) As Byte
 
         For Index As Integer = 0 To totalBytes
             Dim Value As Byte = rawBytes(Index)
             Select Case Value
                 Case 65 To 77, 97 To 109
                     'Uppercase A-M or lowercase a-m
-                    ROT13Bytes(Index) = Value + 13
+                    ROT18Bytes(Index) = Value + 13
                 Case 78 To 90, 110 To 122
                     'Uppercase N-Z or lowercase n-z
-                    ROT13Bytes(Index) = Value - 13
+                    ROT18Bytes(Index) = Value - 13
                 Case 48 To 52
                     '0 to 4
-                    ROT13Bytes(Index) = Value + 5
+                    ROT18Bytes(Index) = Value + 5
                 Case 53 To 57
                     '5 to 9
-                    ROT13Bytes(Index) = Value - 5
+                    ROT18Bytes(Index) = Value - 5
                 Case Else
-                    ROT13Bytes(Index) = Value
+                    ROT18Bytes(Index) = Value
             End Select
         Next
 
-        Dim ROT13Data As String = Encoding.ASCII.GetString(ROT13Bytes)
-        Return ROT13Data
+        Return Encoding.ASCII.GetString(ROT18Bytes)
     End Function
 End Class
 End Namespace

@@ -10,18 +10,17 @@ Public Class LZ4
     Private Shared ReadOnly dec32table As Int32() = {0, 3, 2, 3, 0, 0, 0, 0}
     Private Shared ReadOnly dec64table As Int32() = {0, 0, 0, -1, 0, 1, 2, 3}
 
-    Public Shared Function LZ4_uncompress_safe32(src() As Byte, dst() As Byte, ByVal src_0 As Int32, ByVal dst_0 As Int32, ByVal dst_len As Int32) As Int32
+    Public Shared Function LZ4_uncompress_safe32(src() As Byte, dst() As Byte, ByVal srcOffset As Int32, ByVal dstOffset As Int32, ByVal dst_len As Int32) As Int32
         ' Local Variables
-        Dim op, ip, mEndPosition, cpy, length, readsize, iend, oend, extra As Int32
+        Dim op, ip, match, cpy, length, readsize, dstEnd, oend, extra As Int32
         Dim token As Byte
-        Dim dec32 As Int32() = dec32table
 
-        ip = src_0
-        op = dst_0
-        iend = op + dst_len
-        Dim oendLast As Int32 = iend - 5
-        oend = iend - 8
-        Dim oendCopy As Int32 = iend - 8 - 0
+        ip = srcOffset
+        op = dstOffset
+        dstEnd = op + dst_len
+        Dim oendLast As Int32 = dstEnd - 5
+        oend = dstEnd - 8
+        Dim oendCopy As Int32 = dstEnd - 8
 
         Do While (True)
 
@@ -47,8 +46,8 @@ Public Class LZ4
             If cpy > oend Then
 
                 ' The literals must end exactly at the output end
-                If cpy <> iend Then
-                    Return 0 - (ip - src_0)
+                If cpy <> dstEnd Then
+                    Return 0 - (ip - srcOffset)
                 End If
 
                 Call memcpy(src, ip, dst, op, length)
@@ -70,12 +69,12 @@ Public Class LZ4
             op = cpy
 
             ' Get offset
-            mEndPosition = cpy - LZ4_read16(src, ip)
+            match = cpy - LZ4_read16(src, ip)
             ip += 2
 
             ' Security
-            If mEndPosition < dst_0 Then
-                Return 0 - (ip - src_0)
+            If match < dstOffset Then
+                Return 0 - (ip - srcOffset)
             End If
 
             ' Get MatchLength
@@ -90,68 +89,64 @@ Public Class LZ4
             End If
 
             ' Copy repeated sequence
-            If op - mEndPosition < 4 Then
-                dst(op + 0) = dst(mEndPosition + 0)
-                dst(op + 1) = dst(mEndPosition + 1)
-                dst(op + 2) = dst(mEndPosition + 2)
-                dst(op + 3) = dst(mEndPosition + 3)
+            If op - match < 4 Then
+                dst(op + 0) = dst(match + 0)
+                dst(op + 1) = dst(match + 1)
+                dst(op + 2) = dst(match + 2)
+                dst(op + 3) = dst(match + 3)
                 op += 4
-                mEndPosition += 4
-                mEndPosition -= dec32(op - mEndPosition)
-                LZ4_write32(dst, mEndPosition, op)
-                op += 0
-                mEndPosition -= 0
+                match += 4
+                match -= dec32table(op - match)
+                LZ4_write32(dst, match, op)
             Else
-                LZ4_write32(dst, mEndPosition, op)
+                LZ4_write32(dst, match, op)
                 op += 4
-                mEndPosition += 4
+                match += 4
             End If
 
-            cpy = op + length - 0
+            cpy = op + length
 
             ' Partial block handling
             If cpy > oendCopy Then
                 If cpy > oendLast Then
-                    Return 0 - (ip - src_0)
+                    Return 0 - (ip - srcOffset)
                 End If
 
                 If op < oend Then
-                    readsize = LZ4_wildCopy(dst, mEndPosition, op, oend)
-                    mEndPosition += readsize
+                    readsize = LZ4_wildCopy(dst, match, op, oend)
+                    match += readsize
                     op += readsize
                 End If
 
                 Do While (op < cpy)
-                    dst(op) = dst(mEndPosition)
-                    mEndPosition += 1
+                    dst(op) = dst(match)
+                    match += 1
                     op += 1
                 Loop
                 op = cpy
             Else
                 If op < cpy Then
-                    LZ4_wildCopy(dst, mEndPosition, op, cpy)
+                    LZ4_wildCopy(dst, match, op, cpy)
                 End If
                 op = cpy
             End If
         Loop
 
         ' End of decoding
-        Return ip - src_0
+        Return ip - srcOffset
     End Function
 
-    Public Shared Function LZ4_uncompress_safe64(src() As Byte, dst() As Byte, ByVal src_0 As Int32, ByVal dst_0 As Int32, ByVal dst_len As Int32) As Int32
+    Public Shared Function LZ4_uncompress_safe64(src() As Byte, dst() As Byte, ByVal srcOffset As Int32, ByVal dstOffset As Int32, ByVal dst_len As Int32) As Int32
         ' Local Variables
-        Dim op, ip, mEndPosition, cpy, length, readsize, iend, oend, extra As Int32
+        Dim op, ip, match, cpy, length, readsize, dstEnd, oend, extra As Int32
         Dim token As UInt32
-        Dim dec32 As Int32() = dec32table
-        Dim dec64 As Int32() = dec64table
 
-        ip = src_0
-        op = dst_0
-        iend = op + dst_len
-        Dim oendLast As Int32 = iend - 5
-        oend = iend - 8
-        Dim oendCopy As Int32 = iend - 8 - 4
+        ip = srcOffset
+        op = dstOffset
+        dstEnd = op + dst_len
+        Dim oendLast As Int32 = dstEnd - 5
+        oend = dstEnd - 8
+        Dim oendCopy As Int32 = dstEnd - 8 - 4
 
         Do While (True)
 
@@ -177,8 +172,8 @@ Public Class LZ4
             If cpy > oend Then
 
                 ' The literals must end exactly at the output end
-                If cpy <> iend Then
-                    Return 0 - (ip - src_0)
+                If cpy <> dstEnd Then
+                    Return 0 - (ip - srcOffset)
                 End If
 
                 Call memcpy(src, ip, dst, op, length)
@@ -200,12 +195,12 @@ Public Class LZ4
             op = cpy
 
             ' Get offset
-            mEndPosition = cpy - LZ4_read16(src, ip)
+            match = cpy - LZ4_read16(src, ip)
             ip += 2
 
             ' Security
-            If mEndPosition < dst_0 Then
-                Return 0 - (ip - src_0)
+            If match < dstOffset Then
+                Return 0 - (ip - srcOffset)
             End If
 
             ' Get MatchLength
@@ -220,23 +215,23 @@ Public Class LZ4
             End If
 
             ' Copy repeated sequence
-            If op - mEndPosition < 8 Then
-                Dim dec64Offset As Int32 = dec64(op - mEndPosition)
+            If op - match < 8 Then
+                Dim dec64Offset As Int32 = dec64table(op - match)
 
-                dst(op + 0) = dst(mEndPosition + 0)
-                dst(op + 1) = dst(mEndPosition + 1)
-                dst(op + 2) = dst(mEndPosition + 2)
-                dst(op + 3) = dst(mEndPosition + 3)
+                dst(op + 0) = dst(match + 0)
+                dst(op + 1) = dst(match + 1)
+                dst(op + 2) = dst(match + 2)
+                dst(op + 3) = dst(match + 3)
                 op += 4
-                mEndPosition += 4
-                mEndPosition -= dec32(op - mEndPosition)
-                LZ4_write32(dst, mEndPosition, op)
+                match += 4
+                match -= dec32table(op - match)
+                LZ4_write32(dst, match, op)
                 op += 4
-                mEndPosition -= dec64Offset
+                match -= dec64Offset
             Else
-                LZ4_write64(dst, mEndPosition, op)
+                LZ4_write64(dst, match, op)
                 op += 8
-                mEndPosition += 8
+                match += 8
             End If
 
             cpy = op + length - 4
@@ -244,31 +239,31 @@ Public Class LZ4
             ' Partial block handling
             If cpy > oendCopy Then
                 If cpy > oendLast Then
-                    Return 0 - (ip - src_0)
+                    Return 0 - (ip - srcOffset)
                 End If
 
                 If op < oend Then
-                    readsize = LZ4_wildCopy(dst, mEndPosition, op, oend)
-                    mEndPosition += readsize
+                    readsize = LZ4_wildCopy(dst, match, op, oend)
+                    match += readsize
                     op += readsize
                 End If
 
                 Do While (op < cpy)
-                    dst(op) = dst(mEndPosition)
-                    mEndPosition += 1
+                    dst(op) = dst(match)
+                    match += 1
                     op += 1
                 Loop
                 op = cpy
             Else
                 If op < cpy Then
-                    LZ4_wildCopy(dst, mEndPosition, op, cpy)
+                    LZ4_wildCopy(dst, match, op, cpy)
                 End If
                 op = cpy
             End If
         Loop
 
         ' End of decoding
-        Return ip - src_0
+        Return ip - srcOffset
     End Function
 
     Private Shared Sub memcpy(ByVal src() As Byte, ByVal srcIndex As Int32, ByVal dst() As Byte, ByVal dstIndex As Int32, ByVal length As Int32)
