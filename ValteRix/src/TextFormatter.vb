@@ -17,8 +17,7 @@ Public Class TextFormatter
     ''' </summary>
     Public Sub New()
         oTextBuilder = New Text.StringBuilder
-        Dim oNow As Date = Now
-        oTextBuilder.AppendFormat("Report generated on {0}", oNow).AppendLine().AppendLine()
+        oTextBuilder.AppendFormat("Report generated on {0}", Now).AppendLine().AppendLine()
     End Sub
 
     ''' <summary>
@@ -54,19 +53,17 @@ Public Class TextFormatter
     ''' </summary>
     Public Sub AppendSubTitle(subTitle As String)
         Dim offset As String = String.Empty
-        Dim name As String = subTitle
         oTextBuilder.AppendLine()
         oTextBuilder.Append(offset.PadRight(13))
-        oTextBuilder.AppendLine(name.PadRight(43))
+        oTextBuilder.AppendLine(subTitle.PadRight(43))
         oTextBuilder.AppendLine()
     End Sub
 
     Public Sub AppendSubTitle(offset As Long, subTitle As String)
         Dim strOffset As String = String.Format("0x{0:X8}", offset)
-        Dim name As String = subTitle
         oTextBuilder.AppendLine()
         oTextBuilder.Append(strOffset.PadRight(13))
-        oTextBuilder.AppendLine(name.PadRight(43))
+        oTextBuilder.AppendLine(subTitle.PadRight(43))
         oTextBuilder.AppendLine()
     End Sub
 
@@ -75,17 +72,15 @@ Public Class TextFormatter
     ''' </summary>
     Public Sub AppendSubTitle2(subTitle As String)
         Dim offset As String = String.Empty
-        Dim name As String = subTitle
         oTextBuilder.Append(offset.PadRight(13))
-        oTextBuilder.AppendLine(name.PadRight(43))
+        oTextBuilder.AppendLine(subTitle.PadRight(43))
         oTextBuilder.AppendLine()
     End Sub
 
     Public Sub AppendSubTitle2(offset As Long, subTitle As String)
         Dim strOffset As String = String.Format("0x{0:X8}", offset)
-        Dim name As String = subTitle
         oTextBuilder.Append(strOffset.PadRight(13))
-        oTextBuilder.AppendLine(name.PadRight(43))
+        oTextBuilder.AppendLine(subTitle.PadRight(43))
         oTextBuilder.AppendLine()
     End Sub
 
@@ -132,29 +127,25 @@ Public Class TextFormatter
     Public Sub AppendString(value As String)
         Dim offset As String = String.Empty
         Dim type As String = value.GetType.ToString.Replace("System.", String.Empty)
-        Dim data As String = value
-        InternalAppend(offset, type, data)
+        InternalAppend(offset, type, value)
     End Sub
 
     Public Sub AppendString(value As String, information As String)
         Dim offset As String = String.Empty
         Dim type As String = value.GetType.ToString.Replace("System.", String.Empty)
-        Dim data As String = value
-        InternalAppend(offset, type, data, information)
+        InternalAppend(offset, type, value, information)
     End Sub
 
     Public Sub AppendString(offset As Long, value As String)
         Dim strOffset As String = String.Format("0x{0:X8}", offset)
         Dim type As String = value.GetType.ToString.Replace("System.", String.Empty)
-        Dim data As String = value
-        InternalAppend(strOffset, type, data)
+        InternalAppend(strOffset, type, value)
     End Sub
 
     Public Sub AppendString(offset As Long, value As String, information As String)
         Dim strOffset As String = String.Format("0x{0:X8}", offset)
         Dim type As String = value.GetType.ToString.Replace("System.", String.Empty)
-        Dim data As String = value
-        InternalAppend(strOffset, type, data, information)
+        InternalAppend(strOffset, type, value, information)
     End Sub
 
     ''' <summary>

@@ -185,7 +185,7 @@ Public Class XmlConfig
 
             Using sw As New StreamWriter(fileName, False, Encoding.UTF8)
                 sw.WriteLine(Resources.XmlHeader)
-                sw.WriteLine(Resources.XmlSpace)
+                sw.WriteLine(Resources.XmlCompany)
                 sw.WriteLine(Resources.XmlProduct)
                 sw.WriteLine(Resources.XmlFile)
                 sw.WriteLine(Resources.XmlEndFile)
@@ -199,11 +199,11 @@ Public Class XmlConfig
     End Sub
 
     Private Function SetForUserData() As String
-        m_product = String.Format(Resources.VerTile, _
+        m_product = String.Format(Resources.VerTitle, _
                Assembly.GetEntryAssembly().GetName().Name, _
                Assembly.GetEntryAssembly().GetName().Version.Major)
 
-        Return Path.Combine(Path.Combine(New String() {Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)}), Resources.SoftwareSpace, m_product, Resources.ConfigFile)
+        Return Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), Resources.SoftwareSpace, m_product, Resources.ConfigFile)
     End Function
 
     Private Function GetValue(ByVal keyName As String) As String

@@ -7,9 +7,9 @@ Friend NotInheritable Class Strings
     Public Const SoftwareSpace As String = "ValteRix"
     Public Const ConfigFile As String = "Settings.xml"
     ''' <summary>Formatted with the entry assembly's name and major version.</summary>
-    Public Const VerTile As String = "{0} v{1}"
+    Public Const VerTitle As String = "{0} v{1}"
     Public Const XmlHeader As String = "<?xml version=""1.0"" encoding=""utf-8""?>"
-    Public Const XmlSpace As String = "<Company>"
+    Public Const XmlCompany As String = "<Company>"
     Public Const XmlProduct As String = "<!-- Product -->"
     Public Const XmlFile As String = "<File>"
     Public Const XmlEndFile As String = "</File>"
