@@ -17,17 +17,17 @@ Public Class DebugHelper
     ''' <summary>Dumps the data bytes received to disk in the specified folder.</summary>
     ''' <param name="folderName">The path to the folder to dump the data into.</param>
     ''' <param name="fileName">The desired file name to use.</param>
-    ''' <param name="st">The stream containing the data bytes.</param>
-    Public Shared Sub DumpStream(ByVal folderName As String, ByVal fileName As String, ByVal st As IO.Stream)
+    ''' <param name="stream">The stream containing the data bytes.</param>
+    Public Shared Sub DumpStream(ByVal folderName As String, ByVal fileName As String, ByVal stream As IO.Stream)
         If Not IO.Directory.Exists(folderName) Then
             IO.Directory.CreateDirectory(folderName)
         End If
         Dim filePath As String = IO.Path.Combine(folderName, fileName)
         ' Rewinding copies the whole stream whatever its current position. The stream must be
         ' seekable, and it is left at its end afterwards.
-        st.Seek(0, IO.SeekOrigin.Begin)
+        stream.Seek(0, IO.SeekOrigin.Begin)
         Using fs As New IO.FileStream(filePath, IO.FileMode.Create, IO.FileAccess.Write)
-            st.CopyTo(fs)
+            stream.CopyTo(fs)
         End Using
     End Sub
 
@@ -41,9 +41,9 @@ Public Class DebugHelper
         ' bytes 92 to 103. Offset must be at least count, since seeking before the start throws.
         ' Near the end of the stream fewer bytes come back.
         br.BaseStream.Seek(offset - count, IO.SeekOrigin.Begin)
-        Dim st As String = BitConverter.ToString(br.ReadBytes(count + 4)).Replace("-"c, " "c) & ", " & offset
+        Dim line As String = BitConverter.ToString(br.ReadBytes(count + 4)).Replace("-"c, " "c) & ", " & offset
         Using sw As IO.StreamWriter = IO.File.AppendText(outFile)
-            sw.WriteLine(st)
+            sw.WriteLine(line)
         End Using
     End Sub
 

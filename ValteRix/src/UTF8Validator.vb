@@ -67,10 +67,10 @@ Public Class UTF8Validator
             _length = buffer.Length
             _value = _encoding.GetString(buffer)
 
-            Dim length As Integer = _value.IndexOf(ControlChars.NullChar)
+            Dim nullIndex As Integer = _value.IndexOf(ControlChars.NullChar)
 
-            If length > -1 Then
-                _value = _value.Truncate(length)
+            If nullIndex > -1 Then
+                _value = _value.Truncate(nullIndex)
                 ' Bytes are recounted by encoding the kept text, because a character index is not
                 ' a byte index for multi-byte input. For example, bytes C3 A9 00 41 decode to é,
                 ' null and A; the null is at char 1, and Length becomes 2.

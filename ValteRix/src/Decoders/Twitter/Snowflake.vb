@@ -68,7 +68,7 @@ Public Class Snowflake
             Me._id = id
             ' Bit 63 is masked off, so milliseconds is never negative and has at most 41 bits. For
             ' example, id 4194304 (1 << 22) gives 1 millisecond and zero for every other field.
-            Me._milliseconds = CLng(((id And 9223372036850581504) >> 22))
+            Me._milliseconds = (id And 9223372036850581504) >> 22
             ' Bits 17 to 21 are read as the data center, bits 12 to 16 as the worker and the low
             ' 12 bits as the sequence.
             Me._dataCenterId = CInt((id And 4063232) >> 17)

@@ -39,16 +39,13 @@ Namespace Serialization.PropertyStore
 		''' consumed. Any exception returns False.
 		''' </summary>
 		Public Function TryRead(br As BinaryReader) As Boolean Implements [IBinaryTryReadable].TryRead
-			Dim t As UInt16
 			Try
-				t = br.ReadUInt16()
-				_type = CType(t, VarEnum)
+				_type = CType(br.ReadUInt16(), VarEnum)
 				If br.ReadUInt16() <> Nothing Then
 					Return (False)
 				End If
 
-				Dim variantType As VarEnum = Me.Type
-				Select Case variantType
+				Select Case Me.Type
 					Case VarEnum.VT_EMPTY
 						_value = Nothing
 					Case VarEnum.VT_NULL
@@ -226,19 +223,19 @@ Namespace Serialization.PropertyStore
 		End Function
 
 		''' <summary>
-		''' cChars is the byte count of "a" in the code page, so the character count becomes bytes.
+		''' bytesPerChar is the byte count of "a" in the code page, so the character count becomes bytes.
 		''' For example, 5 characters at one byte each read 8 bytes after alignment.
 		''' </summary>
 		Private Function ReadVtBString(br As BinaryReader) As [String]
 			Dim length As Int32
-			Dim cChars As Int32 = _encoding.GetByteCount("a")
-			Dim name As Byte()
+			Dim bytesPerChar As Int32 = _encoding.GetByteCount("a")
+			Dim bytes As Byte()
 
 			length = br.ReadInt32()
 
-			name = br.ReadBytes(Get4ByteAlignedValue(length * cChars))
+			bytes = br.ReadBytes(Get4ByteAlignedValue(length * bytesPerChar))
 
-			Return _encoding.GetString(name).Trim(Convert.ToChar(0))
+			Return _encoding.GetString(bytes).Trim(Convert.ToChar(0))
 		End Function
 
 		''' <summary>
@@ -309,30 +306,30 @@ Namespace Serialization.PropertyStore
 
 		Private Function ReadVtString(reader As BinaryReader) As String
 			Dim length As Int32
-			Dim cChars As Int32 = _encoding.GetByteCount("a")
-			Dim name As Byte()
+			Dim bytesPerChar As Int32 = _encoding.GetByteCount("a")
+			Dim bytes As Byte()
 
 			length = (reader.ReadInt32())
 
-			name = reader.ReadBytes(Get4ByteAlignedValue(length * cChars))
+			bytes = reader.ReadBytes(Get4ByteAlignedValue(length * bytesPerChar))
 
-			Return _encoding.GetString(name).Trim(Convert.ToChar(0))
+			Return _encoding.GetString(bytes).Trim(Convert.ToChar(0))
 		End Function
 
 		' 1 x DWORD   -  Character count of the string.
 		' n*2 x BYTE  -  Unicode string, padded to a 4-byte boundary.
 		Private Function ReadVtUnicodeString(reader As BinaryReader) As String
 			Dim length As Int32
-			Dim cChars As Int32 = System.Text.Encoding.Unicode.GetByteCount("a")
-			Dim name As Byte()
+			Dim bytesPerChar As Int32 = System.Text.Encoding.Unicode.GetByteCount("a")
+			Dim bytes As Byte()
 
 			length = (reader.ReadInt32())
 
 			' Characters times two, rounded up; e.g. 3 characters read 8 bytes, and trailing NULs
 			' are trimmed.
-			name = reader.ReadBytes(Get4ByteAlignedValue(length * cChars))
+			bytes = reader.ReadBytes(Get4ByteAlignedValue(length * bytesPerChar))
 
-			Return System.Text.Encoding.Unicode.GetString(name).Trim(Convert.ToChar(0))
+			Return System.Text.Encoding.Unicode.GetString(bytes).Trim(Convert.ToChar(0))
 		End Function
 
 		Private Function ReadVtFileTime(reader As BinaryReader) As DateTime
